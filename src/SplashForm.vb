@@ -20,7 +20,7 @@ Public NotInheritable Class SplashForm
         ' Retrieve background from an assembly resources.
         _background = New Bitmap(Reflection.Assembly.GetEntryAssembly().GetManifestResourceStream("EnhanceMy8.bwf.png"))
         ' Translate form title and form caption.
-        Text = String.Format(Localizator.SG.Tr("2094", 1174) + "{0}")
+        Text = String.Format(Localizator.SG.Tr("2094", 1174) + "{0}", "")
         titleLabel.Text = String.Format(Localizator.SG.Tr("2094", 1175), "Enhanc2eMy", "{0}")
         ' Ignore IllegalCrossThreadCalls.
         CheckForIllegalCrossThreadCalls = False
