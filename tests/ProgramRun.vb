@@ -1,0 +1,174 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts the built program in an application domain of its own, through its Sub Main, with its own user folders and
+''' settings, and runs steps on its UI thread.
+''' </summary>
+Public NotInheritable Class ProgramRun
+    Implements IDisposable
+    Public ReadOnly Home As String
+    Public ReadOnly Agent As Agent
+    Private ReadOnly thread As Thread
+
+    ''' <summary>Makes a new home with its own user folders, for a run or for several runs that follow each other.</summary>
+    Public Shared Function NewHome() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "security-test-" & Guid.NewGuid().ToString("N"))).FullName
+    End Function
+
+    ''' <summary>Starts the program and waits for its main window; settings are App.config's appSettings to change.</summary>
+    Public Sub New(Optional home As String = Nothing, Optional settings As Dictionary(Of String, String) = Nothing)
+        Me.Home = If(home, NewHome())
+        Environment.SetEnvironmentVariable("HOME", Me.Home)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Me.Home, "config"))
+        Environment.SetEnvironmentVariable("TMPDIR", Directory.CreateDirectory(Path.Combine(Me.Home, "tmp")).FullName)
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(Agent).Assembly.CodeBase).LocalPath), "Security.exe")
+        Dim config As XDocument = XDocument.Load(exe & ".config")
+        For Each pair As KeyValuePair(Of String, String) In If(settings, New Dictionary(Of String, String)())
+            config.Descendants("add").First(Function(e) e.Attribute("key").Value = pair.Key).SetAttributeValue("value", pair.Value)
+        Next
+        Dim configPath As String = Path.Combine(Me.Home, "app.config")
+        config.Save(configPath)
+        Dim setup As New AppDomainSetup() With {.ApplicationBase = Path.GetDirectoryName(exe), .ConfigurationFile = configPath}
+        Dim domain As AppDomain = AppDomain.CreateDomain("program", Nothing, setup)
+        Agent = DirectCast(domain.CreateInstanceAndUnwrap(GetType(Agent).Assembly.FullName, GetType(Agent).FullName), Agent)
+        thread = New Thread(Sub() domain.ExecuteAssembly(exe))
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        WaitFor(Function() Agent.IsReady(), "the main window")
+    End Sub
+
+    ''' <summary>Waits until the condition holds, failing the test after 30 seconds.</summary>
+    Public Shared Sub WaitFor(condition As Func(Of Boolean), what As String)
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
+        Do Until condition()
+            If DateTime.Now > deadline Then Throw New TimeoutException("waited for " & what)
+            Thread.Sleep(100)
+        Loop
+    End Sub
+
+    ''' <summary>Waits for a dialog and gives back its texts.</summary>
+    Public Function Dialog() As String
+        WaitFor(Function() Agent.DialogText() <> "", "a dialog")
+        Return Agent.DialogText()
+    End Function
+
+    ''' <summary>True once the program has ended.</summary>
+    Public ReadOnly Property Ended As Boolean
+        Get
+            Return Not thread.IsAlive
+        End Get
+    End Property
+
+    ''' <summary>Closes the main window, answering each question with the answer given, and waits for the end.</summary>
+    Public Sub Close(Optional answer As String = "No")
+        Agent.Post(Sub(form) form.Close())
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
+        Do Until Ended OrElse DateTime.Now > deadline
+            If Agent.DialogText() <> "" Then Agent.Answer(If(Agent.HasButton(answer), answer, "OK"))
+            Thread.Sleep(200)
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Ended Then Close()
+    End Sub
+End Class
+
+''' <summary>
+''' Lives in the program's application domain: finds its forms and runs steps on its UI thread.
+''' </summary>
+Public Class Agent
+    Inherits MarshalByRefObject
+
+    Private ReadOnly seen As New HashSet(Of String)()
+
+    ''' <summary>Notes the name of each form that shows, from the start on.</summary>
+    Public Sub New()
+        Dim watcher As New Thread(Sub()
+                                      Do
+                                          Dim names As String() = Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Visible).Select(Function(f) f.GetType().Name).ToArray()
+                                          SyncLock seen
+                                              seen.UnionWith(names)
+                                          End SyncLock
+                                          Thread.Sleep(20)
+                                      Loop
+                                  End Sub) With {.IsBackground = True}
+        watcher.Start()
+    End Sub
+
+    ''' <summary>The names of the forms that have shown since the last call.</summary>
+    Public Function FormsSeen() As String()
+        SyncLock seen
+            FormsSeen = seen.ToArray()
+            seen.Clear()
+        End SyncLock
+    End Function
+
+    Public Overrides Function InitializeLifetimeService() As Object
+        Return Nothing
+    End Function
+
+    Private Shared Function Main() As Form
+        Return Application.OpenForms.OfType(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MainForm")
+    End Function
+
+    Private Shared Function Dialogs() As Form()
+        Return Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).ToArray()
+    End Function
+
+    Public Function IsReady() As Boolean
+        Dim form As Form = Main()
+        Return form IsNot Nothing AndAlso form.Visible
+    End Function
+
+    ''' <summary>Runs the step on the UI thread and gives back what it gives.</summary>
+    Public Function Run(work As Func(Of Form, Object)) As Object
+        Dim form As Form = Main()
+        Return form.Invoke(work, form)
+    End Function
+
+    ''' <summary>Starts the step on the UI thread without waiting for it, as a click does.</summary>
+    Public Sub Post(work As Action(Of Form))
+        Dim form As Form = Main()
+        form.BeginInvoke(work, form)
+    End Sub
+
+    ''' <summary>The texts of the open dialogs, or "" when there is none.</summary>
+    Public Function DialogText() As String
+        Return String.Join(vbLf, Dialogs().Select(Function(f) Texts(f)))
+    End Function
+
+    Private Shared Function Texts(control As Control) As String
+        Return String.Join(vbLf, {control.Text}.Concat(control.Controls.Cast(Of Control)().Select(Function(c) Texts(c))).Where(Function(t) t <> ""))
+    End Function
+
+    Public Function HasButton(text As String) As Boolean
+        Return Dialogs().Any(Function(f) Buttons(f).Any(Function(b) b.Text.Replace("&", "") = text))
+    End Function
+
+    Private Shared Function Buttons(control As Control) As IEnumerable(Of Button)
+        Return control.Controls.OfType(Of Button)().Concat(control.Controls.Cast(Of Control)().SelectMany(Function(c) Buttons(c)))
+    End Function
+
+    ''' <summary>Clicks the button with that text on the newest dialog.</summary>
+    Public Sub Answer(text As String)
+        Dim dialog As Form = Dialogs().Last()
+        Dim button As Button = Buttons(dialog).First(Function(b) b.Text.Replace("&", "") = text)
+        dialog.BeginInvoke(New Action(AddressOf button.PerformClick))
+    End Sub
+
+    ''' <summary>Clicks the main window's ribbon item of that name, as the user does.</summary>
+    Public Sub Click(itemName As String)
+        Dim form As Form = Main()
+        form.BeginInvoke(New Action(AddressOf Field(Of DevExpress.XtraBars.BarItem)(form, itemName).PerformClick))
+    End Sub
+
+    ''' <summary>A private field of the form or of a control, such as a ribbon button of the main window.</summary>
+    Public Shared Function Field(Of T)(owner As Object, name As String) As T
+        Return DirectCast(owner.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(owner), T)
+    End Function
+End Class

@@ -1,0 +1,99 @@
+Imports System.IO
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraBars.Docking
+
+Public Class ProgramTests
+    Private Shared Function ErrorLog(run As ProgramRun) As String
+        Dim log As String = Path.Combine(run.Home, "config", "Security", "errors.log")
+        Return If(File.Exists(log), File.ReadAllText(log), "")
+    End Function
+
+    <Fact>
+    Public Sub StartShowsTheSplashThenTheMainWindowWithSixPagesAndClosesWithoutError()
+        Using run As New ProgramRun()
+            Assert.Contains("SplashForm", run.Agent.FormsSeen())
+            Assert.Equal(6, CInt(run.Agent.Run(Function(f) Agent.Field(Of Ribbon.RibbonControl)(f, "ribbonControl1").Pages.Count)))
+            run.Close()
+            Assert.True(run.Ended)
+            Assert.Equal("", ErrorLog(run))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("btnHiddenScan", "")>
+    <InlineData("btnUnhideScan", "/s")>
+    <InlineData("btnClearCache", "/l")>
+    <InlineData("btnExclFromScan", "/r")>
+    Public Sub PowerMenuAsksWindowsAndClosesWithoutThePrompt(item As String, flag As String)
+        Using run As New ProgramRun()
+            Dim bin As String = Directory.CreateDirectory(Path.Combine(run.Home, "bin")).FullName
+            File.WriteAllText(Path.Combine(bin, "shutdown.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > """ & bin & "/asked""" & vbLf)
+            Process.Start("chmod", "+x " & bin & "/shutdown.exe").WaitForExit()
+            Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+            Assert.Contains(item, CStr(run.Agent.Run(Function(f) String.Join(" ", Agent.Field(Of BarSubItem)(f, "btnScanners").LinksPersistInfo.Select(Function(l) l.Item.Name)))))
+            run.Agent.Click(item)
+            ProgramRun.WaitFor(Function() run.Ended, "the end")
+            Assert.Equal(flag, If(File.Exists(bin & "/asked"), File.ReadAllText(bin & "/asked").Trim(), ""))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsNameVersionAndLicenceState()
+        Using run As New ProgramRun()
+            run.Agent.Click("btRestoreLastHidden")
+            Dim text As String = run.Dialog()
+            Assert.Contains("Security 5.1.0.0", text)
+            Assert.Contains("Trial: 30 days left", text)
+            run.Agent.Answer("OK")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HiddenCommandReportsItsLaunchErrorAndTheProgramGoesOn()
+        Using run As New ProgramRun()
+            run.Agent.Click("btUnhideSelected")
+            run.Dialog()
+            run.Agent.Answer("Yes")
+            ProgramRun.WaitFor(Function() ErrorLog(run) <> "", "the error log")
+            run.Dialog()
+            run.Agent.Answer("OK")
+            ProgramRun.WaitFor(Function() run.Agent.HasButton("OK"), "the message after the command")
+            run.Agent.Answer("OK")
+            Assert.Contains("SplashForm", run.Agent.FormsSeen())
+            Assert.True(run.Agent.IsReady())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DashboardCaptionFollowsTheCountOfEntries()
+        Using run As New ProgramRun()
+            Dim caption As Func(Of Form, Object) = Function(f) Agent.Field(Of DockPanel)(f, "dockPanel1").Text
+            Assert.Equal("[1047]", run.Agent.Run(caption))
+            run.Agent.Run(Function(f) Write())
+            Assert.Equal("[1048]", run.Agent.Run(caption))
+            run.Agent.Run(Function(f) Write())
+            Assert.Equal("[1049]", run.Agent.Run(caption))
+        End Using
+    End Sub
+
+    Private Shared Function Write() As Object
+        EventJournal.Write(New JournalEntry("test", JournalLevel.Warning, "title", "text"))
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub ClosingSavesWindowStateAndDashboardForTheNextStart()
+        Dim home As String = ProgramRun.NewHome()
+        Using run As New ProgramRun(home)
+            run.Agent.Run(Function(f)
+                              Agent.Field(Of DockPanel)(f, "dockPanel1").Size = New Size(800, 150)
+                              Return Write()
+                          End Function)
+            run.Close()
+        End Using
+        Using run As New ProgramRun(home)
+            Assert.Equal(New Size(800, 150), run.Agent.Run(Function(f) Agent.Field(Of DockPanel)(f, "dockPanel1").Size))
+            Assert.Equal(1, run.Agent.Run(Function(f) Agent.Field(Of MainPanel)(f, "dashboardDockResult").GetItemCount()))
+        End Using
+    End Sub
+End Class
