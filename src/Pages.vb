@@ -225,11 +225,13 @@ Public Class ControlSection
     End Sub
 
     Public Sub New(title As String, columns As Integer, controls As Control())
-        Dim box As New GroupBox() With {.Text = title, .AutoSize = True, .Dock = DockStyle.Fill}
+        Dim box As New GroupBox() With {.Text = title, .Dock = DockStyle.Fill}
         Dim table As New TableLayoutPanel() With {.ColumnCount = columns, .AutoSize = True, .Dock = DockStyle.Fill}
         table.Controls.AddRange(controls)
         box.Controls.Add(table)
         Me.Controls.Add(box)
+        AutoSize = False
+        Height = table.PreferredSize.Height + 30
     End Sub
 End Class
 

@@ -21,6 +21,11 @@ Public NotInheritable Class ProgramRun
 
     ''' <summary>Starts the program and waits for its main window; settings are App.config's appSettings to change.</summary>
     Public Sub New(Optional home As String = Nothing, Optional settings As Dictionary(Of String, String) = Nothing)
+        If home Is Nothing Then
+            ' The registry's files don't follow HOME: a new home starts without the program's key.
+            Dim key As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "registry", "CurrentUser", "software", "security")
+            If Directory.Exists(key) Then Directory.Delete(key, True)
+        End If
         Me.Home = If(home, NewHome())
         Environment.SetEnvironmentVariable("HOME", Me.Home)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Me.Home, "config"))
@@ -94,7 +99,7 @@ Public Class Agent
                                           SyncLock seen
                                               seen.UnionWith(names)
                                           End SyncLock
-                                          Thread.Sleep(20)
+                                          Thread.Sleep(2)
                                       Loop
                                   End Sub) With {.IsBackground = True}
         watcher.Start()
@@ -143,7 +148,8 @@ Public Class Agent
     End Function
 
     Private Shared Function Texts(control As Control) As String
-        Return String.Join(vbLf, {control.Text}.Concat(control.Controls.Cast(Of Control)().Select(Function(c) Texts(c))).Where(Function(t) t <> ""))
+        Dim message As FieldInfo = control.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return String.Join(vbLf, {control.Text, If(message Is Nothing, "", CStr(message.GetValue(control)))}.Concat(control.Controls.Cast(Of Control)().Select(Function(c) Texts(c))).Where(Function(t) t <> ""))
     End Function
 
     Public Function HasButton(text As String) As Boolean
