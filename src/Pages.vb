@@ -80,7 +80,12 @@ Public MustInherit Class RunnableElement
                                          End Try
                                          Dim finish As SendOrPostCallback = Sub(s)
                                                                                 running = False
-                                                                                If failure Is Nothing Then ShowResult(result) Else ErrorReporter.ReportAction(failure)
+                                                                                Try
+                                                                                    If failure IsNot Nothing Then Throw failure
+                                                                                    ShowResult(result)
+                                                                                Catch ex As Exception
+                                                                                    ErrorReporter.ReportAction(ex)
+                                                                                End Try
                                                                                 RaiseEvent Stopped(Me, EventArgs.Empty)
                                                                             End Sub
                                          If context Is Nothing Then finish(Nothing) Else context.Post(finish, Nothing)

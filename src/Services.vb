@@ -248,6 +248,10 @@ Public NotInheritable Class EventJournal
     Public Shared Sub Write(entry As JournalEntry)
         If panel IsNot Nothing Then panel.AddEntry(entry)
     End Sub
+
+    Public Shared Sub Clear()
+        If panel IsNot Nothing Then panel.Clear()
+    End Sub
 End Class
 
 ''' <summary>

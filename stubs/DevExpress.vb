@@ -361,7 +361,7 @@ Namespace DevExpress.XtraBars.Ribbon
 
         Private Sub ShowHeaders()
             If InvokeRequired Then
-                BeginInvoke(New Action(AddressOf ShowHeaders))
+                If IsHandleCreated AndAlso Not IsDisposed Then BeginInvoke(New Action(AddressOf ShowHeaders))
                 Return
             End If
             If selected Is Nothing OrElse Not Pages.Contains(selected) Then selected = Pages.FirstOrDefault()

@@ -30,6 +30,9 @@ Public NotInheritable Class ProgramRun
         Environment.SetEnvironmentVariable("HOME", Me.Home)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Me.Home, "config"))
         Environment.SetEnvironmentVariable("TMPDIR", Directory.CreateDirectory(Path.Combine(Me.Home, "tmp")).FullName)
+        If Environment.GetEnvironmentVariable("SMART_DISK_FOLDER") Is Nothing Then
+            Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/disks")))
+        End If
         Dim exe As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(Agent).Assembly.CodeBase).LocalPath), "Security.exe")
         Dim config As XDocument = XDocument.Load(exe & ".config")
         For Each pair As KeyValuePair(Of String, String) In If(settings, New Dictionary(Of String, String)())

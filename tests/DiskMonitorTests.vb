@@ -1,0 +1,141 @@
+Imports System.IO
+Imports DevExpress.XtraBars.Ribbon
+Imports HDDObserver.Implementation
+
+Public Class DiskMonitorTests
+    Implements IDisposable
+    Private ReadOnly saved As String = Environment.GetEnvironmentVariable("SMART_DISK_FOLDER")
+    Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "disks-" & Guid.NewGuid().ToString("N"))).FullName
+
+    Public Sub New()
+        Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", saved)
+        Directory.Delete(folder, True)
+    End Sub
+
+    ''' <summary>Writes a disk: attributes 1, 5 (current given, threshold 10) and 194 (raw: the temperature).</summary>
+    Private Function MakeDisk(name As String, Optional current As Integer = 100, Optional temperature As Integer = 40, Optional checksumOff As Integer = 0) As String
+        Dim sectors(1023) As Byte
+        Dim rows As Integer()() = {({1, 100, 51, 0}), ({5, current, 10, 3}), ({194, 60, 0, temperature})}
+        For i As Integer = 0 To 2
+            Dim o As Integer = 2 + 12 * i
+            sectors(o) = CByte(rows(i)(0)) : sectors(o + 3) = CByte(rows(i)(1)) : sectors(o + 4) = CByte(rows(i)(1)) : sectors(o + 5) = CByte(rows(i)(3))
+            sectors(512 + o) = CByte(rows(i)(0)) : sectors(512 + o + 1) = CByte(rows(i)(2))
+        Next
+        sectors(511) = CByte((512 - sectors.Take(511).Sum(Function(b) CInt(b)) Mod 256 + checksumOff) Mod 256)
+        Dim file As String = Path.Combine(folder, name & ".smart")
+        IO.File.WriteAllBytes(file, sectors)
+        Return file
+    End Function
+
+    Private Shared Function Texts(control As Control) As String
+        Return String.Join("|", control.Controls.Cast(Of Control)().SelectMany(Function(c) {c.Text, Texts(c)}).Where(Function(t) t <> ""))
+    End Function
+
+    Private Shared Function ErrorLog(run As ProgramRun) As String
+        Dim log As String = Path.Combine(run.Home, "config", "Security", "errors.log")
+        Return If(File.Exists(log), File.ReadAllText(log), "")
+    End Function
+
+    Private Shared Sub WaitForPages(run As ProgramRun, smartEntries As Integer)
+        ProgramRun.WaitFor(Function() CBool(run.Agent.Run(Function(f) Agent.Field(Of Boolean)(f, "pagesReady"))), "the disk pages")
+        ProgramRun.WaitFor(Function() CInt(run.Agent.Run(Function(f) DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(0), ScanPage).Entries.Where(Function(e) e.Title = "[1045]").Count())) = smartEntries, "the SMART entries")
+    End Sub
+
+    <Fact>
+    Public Sub EachPageOpensFromTheFirstPageAndTheWrongChecksumDiskHasNoSmartEntry()
+        Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/disks")))
+        Using run As New ProgramRun()
+            WaitForPages(run, 2)
+            Dim opened As String = CStr(run.Agent.Run(Function(f)
+                                                          Dim page As ScanPage = DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(0), ScanPage)
+                                                          Return String.Join(",", page.Entries.ToArray().Select(Function(e)
+                                                                                                                    page.SelectEntry(e)
+                                                                                                                    Return If(Agent.Field(Of Panel)(f, "panel1").Controls.Contains(e.Host), e.Title, "not shown")
+                                                                                                                End Function))
+                                                      End Function))
+            Dim drives As Integer = DriveInfo.GetDrives().Count(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady)
+            Assert.EndsWith(String.Concat(Enumerable.Repeat(",[1036]", drives)) & ",[1038],,[1041],[1041],[1043],[1045],[1045]", opened)
+            Threading.Thread.Sleep(1500)
+            Assert.Equal("", ErrorLog(run))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SizesAreThoseOfDriveInfo()
+        Dim snapshot As DiskSnapshot = New SnapshotProvider().GetSnapshot()
+        Dim drives As DriveInfo() = DriveInfo.GetDrives().Where(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady).ToArray()
+        Assert.Equal(drives.Select(Function(d) d.Name & d.TotalSize), snapshot.Disks().Select(Function(d) d.Name & d.TotalSize))
+        Assert.Contains(FormatSize(drives(0).TotalSize), Texts(New DiskPage(snapshot, 0)))
+        Assert.Contains("Drives|" & drives.Length & "|Total size|" & FormatSize(drives.Sum(Function(d) d.TotalSize)), Texts(New SummaryPage(snapshot)))
+    End Sub
+
+    <Fact>
+    Public Sub HealthPageNamesAttributesAtOrBelowTheirThreshold()
+        MakeDisk("a", 11)
+        MakeDisk("b", 10)
+        Assert.Contains("a: Good" & Environment.NewLine & "b: Failing: 5 (10 <= 10)", Texts(New HealthPage(New SnapshotProvider().GetSnapshot()).GetElements()(0)))
+    End Sub
+
+    <Fact>
+    Public Sub DiskWithWrongChecksumOrShortFileHasNoSmartData()
+        MakeDisk("bad", checksumOff:=1)
+        File.WriteAllBytes(Path.Combine(folder, "short.smart"), New Byte(600) {})
+        MakeDisk("good")
+        Dim reader As New SmartReader()
+        reader.Init()
+        Assert.Equal({False, True, False}, Enumerable.Range(0, 3).Select(Function(i)
+                                                                             reader.Refresh(i)
+                                                                             Return reader.IsSmartCorrect
+                                                                         End Function))
+        Assert.Single(New SnapshotProvider().GetSnapshot().SmartData())
+    End Sub
+
+    <Fact>
+    Public Sub TemperaturesComeFromAttribute194AndStayInTheHistoryAfterARestart()
+        Dim home As String = ProgramRun.NewHome()
+        MakeDisk("t", temperature:=41)
+        Using run As New ProgramRun(home)
+            WaitForPages(run, 1)
+            run.Close()
+        End Using
+        MakeDisk("t", temperature:=43)
+        Using run As New ProgramRun(home)
+            WaitForPages(run, 1)
+            Assert.Equal("41,43", run.Agent.Run(Function(f) String.Join(",", GraphSaver.Values(Path.Combine(Environment.GetEnvironmentVariable("SMART_DISK_FOLDER"), "t.smart")))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PagesFollowAChangeOfTheFilesAtTheNextRefresh()
+        MakeDisk("c")
+        Using run As New ProgramRun()
+            WaitForPages(run, 1)
+            MakeDisk("c", 9)
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(Function(f) Texts(Agent.Field(Of HealthPage)(f, "healthView").GetElements()(0)))).Contains("c: Failing: 5 (9 <= 10)"), "the health page")
+            Assert.Contains("5|9|9|10|3", CStr(run.Agent.Run(Function(f) String.Join(",", Agent.Field(Of AttributePage)(f, "attributeView").Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckNowReadsTheDiskAgain()
+        MakeDisk("d")
+        Dim reader As New SmartReader()
+        reader.Init()
+        Dim element As New SmartRunnable(reader, 0)
+        element.LoadContent()
+        Assert.Contains("d: Good", Texts(element))
+        MakeDisk("d", checksumOff:=1)
+        Dim stopped As Boolean
+        AddHandler element.Stopped, Sub() stopped = True
+        element.StartRun()
+        ProgramRun.WaitFor(Function()
+                               Application.DoEvents()
+                               Return stopped
+                           End Function, "the check")
+        Assert.Contains("d: Checksum error", Texts(element))
+    End Sub
+End Class
