@@ -33,16 +33,6 @@ Public Class PagesTests
             Assert.False(CBool(run.Agent.Run(Function(f) Shown(f) Is Page(f, 1).Entries(3).Host)))
         End Using
     End Sub
-End Class
-
-Public Class PagesRunTests
-    Private Shared Function Page(f As Form, index As Integer) As ScanPage
-        Return DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(index), ScanPage)
-    End Function
-
-    Private Shared Function Shown(f As Form) As ElementHost
-        Return Agent.Field(Of Panel)(f, "panel1").Controls.OfType(Of ElementHost)().FirstOrDefault()
-    End Function
 
     <Fact>
     Public Sub FirstOpeningOfAHostThatLoadsGoesThroughTheProgressFormOnlyOnce()

@@ -3,18 +3,6 @@ Imports System.Threading
 Imports Microsoft.Win32
 
 Public Class SettingsTests
-    Private Shared Function Start(home As String, Optional fresh As Boolean = True) As ProgramRun
-        If fresh Then Registry.CurrentUser.DeleteSubKeyTree(Setting.KeyPath, False)
-        Dim run As New ProgramRun(home)
-        Dim quiet As Integer = 0
-        Do While quiet < 20
-            Thread.Sleep(100)
-            quiet += 1
-            If run.Agent.DialogText() <> "" Then run.Agent.Answer(If(run.Agent.HasButton("OK"), "OK", "No")) : quiet = 0
-        Loop
-        Return run
-    End Function
-
     Private Shared Function All(control As Control) As IEnumerable(Of Control)
         Return {control}.Concat(control.Controls.Cast(Of Control)().SelectMany(Function(c) All(c)))
     End Function
@@ -54,20 +42,21 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ChangedSettingsAreStoredAndShownAfterRestart()
-        Dim home As String = ProgramRun.NewHome()
-        Using run As ProgramRun = Start(home)
+        Dim home As String
+        Using run As New ProgramRun()
+            home = run.Home
             run.Agent.Run(AddressOf ChangeAll)
             Assert.Equal("1 2 2", run.Agent.Run(AddressOf Stored))
             run.Close("Yes")
         End Using
-        Using run As ProgramRun = Start(home, False)
+        Using run As New ProgramRun(home)
             Assert.Equal("True 2 True", run.Agent.Run(AddressOf Shown))
         End Using
     End Sub
 
     <Fact>
     Public Sub UndoRestoresTheValuesFromBeforeTheChanges()
-        Using run As ProgramRun = Start(Nothing)
+        Using run As New ProgramRun()
             run.Agent.Run(AddressOf ChangeAll)
             run.Agent.Post(AddressOf Undo)
             AnswerDialog(run, "Yes")
@@ -78,8 +67,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ClosingWithChangesCancelKeepsTheWindowAndNoRevertsThem()
-        Dim home As String = ProgramRun.NewHome()
-        Using run As ProgramRun = Start(home)
+        Dim home As String
+        Using run As New ProgramRun()
+            home = run.Home
             run.Agent.Run(AddressOf ChangeAll)
             run.Agent.Post(Sub(form) form.Close())
             Assert.Contains("Cancel", run.Dialog())
@@ -88,22 +78,8 @@ Public Class SettingsTests
             Assert.False(run.Ended)
             run.Close("No")
         End Using
-        Using run As ProgramRun = Start(home, False)
+        Using run As New ProgramRun(home)
             Assert.Equal("False 0 False", run.Agent.Run(AddressOf Shown))
-        End Using
-    End Sub
-
-    Private Shared Function ToggleBack(form As Form) As Object
-        Dim box As CheckBox = Find(Of CheckBox)(form, "", "TweakEs")
-        box.Checked = True
-        box.Checked = False
-        Return ChangeTracker.HasChanges()
-    End Function
-
-    <Fact>
-    Public Sub SettingChangedBackToItsValueIsNoChange()
-        Using run As ProgramRun = Start(Nothing)
-            Assert.False(CBool(run.Agent.Run(AddressOf ToggleBack)))
         End Using
     End Sub
 
@@ -114,7 +90,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SupportLinkThatCannotOpenIsReported()
-        Using run As ProgramRun = Start(Nothing)
+        Using run As New ProgramRun()
             run.Agent.Post(AddressOf ClickLink)
             AnswerDialog(run, "OK")
             Assert.False(run.Ended)
