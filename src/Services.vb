@@ -259,7 +259,7 @@ End Class
 ''' </summary>
 Public Class MainPanel
     Inherits UserControl
-    Private ReadOnly list As New ListBox() With {.Dock = DockStyle.Fill, .IntegralHeight = False}
+    Private ReadOnly list As New ListBox() With {.Dock = DockStyle.Fill, .IntegralHeight = False, .ForeColor = SystemColors.WindowText}
     Private ReadOnly entries As New List(Of JournalEntry)()
     Private countChanged As EventHandler
 

@@ -473,7 +473,7 @@ Namespace DevExpress.XtraBars.Docking
     ''' <summary>A panel whose caption stands along the bottom edge; a click on it shows or hides its content.</summary>
     Public Class DockPanel
         Inherits Panel
-        Private ReadOnly captionButton As New Button() With {.Dock = DockStyle.Bottom, .Height = 23, .TextAlign = ContentAlignment.MiddleLeft}
+        Private ReadOnly captionButton As New Button() With {.Dock = DockStyle.Bottom, .Height = 23, .TextAlign = ContentAlignment.MiddleLeft, .ForeColor = SystemColors.ControlText}
         Private visibilityValue As DockVisibility = DockVisibility.Visible
         Private panelSize As Size = New Size(200, 200)
         Public ReadOnly Property Options As New DockPanelOptions()
