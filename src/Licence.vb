@@ -7,7 +7,7 @@ Public NotInheritable Class StartupHelper
     Public Const TrialDays As Integer = 30
     Private Const KeyPath As String = "Software\Security"
     Private Shared registered As Boolean
-    Private Shared stateChanged As EventHandler
+    Private Shared Event StateChanged As EventHandler
 
     ''' <summary>Records the date of the first start, once.</summary>
     Public Shared Sub MarkStarted(record As Boolean)
@@ -47,12 +47,12 @@ Public NotInheritable Class StartupHelper
         If showMessage Then MessageHelper.ShowMessage(LicenceState())
         If now <> registered Then
             registered = now
-            If stateChanged IsNot Nothing Then stateChanged(Nothing, EventArgs.Empty)
+            RaiseEvent StateChanged(Nothing, EventArgs.Empty)
         End If
     End Sub
 
     Public Shared Sub AddStateChangedHandler(handler As EventHandler)
-        stateChanged = DirectCast([Delegate].Combine(stateChanged, handler), EventHandler)
+        AddHandler StateChanged, handler
     End Sub
 
     Friend Shared Sub SaveKey(name As String, key As String)

@@ -260,7 +260,7 @@ End Class
 ''' </summary>
 Public NotInheritable Class DockLayoutHelper
     Private Shared attached As Boolean
-    Private Shared handlers As EventHandler
+    Private Shared Event NavigationRequested As EventHandler
 
     Public Shared Sub Attach()
         attached = True
@@ -271,11 +271,11 @@ Public NotInheritable Class DockLayoutHelper
     End Sub
 
     Public Shared Sub AddNavigationHandler(handler As EventHandler)
-        handlers = DirectCast([Delegate].Combine(handlers, handler), EventHandler)
+        AddHandler NavigationRequested, handler
     End Sub
 
     Public Shared Sub Navigate(target As Type)
-        If attached AndAlso handlers IsNot Nothing Then handlers(target, EventArgs.Empty)
+        If attached Then RaiseEvent NavigationRequested(target, EventArgs.Empty)
     End Sub
 End Class
 

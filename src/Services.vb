@@ -261,7 +261,7 @@ Public Class MainPanel
     Inherits UserControl
     Private ReadOnly list As New ListBox() With {.Dock = DockStyle.Fill, .IntegralHeight = False, .ForeColor = SystemColors.WindowText}
     Private ReadOnly entries As New List(Of JournalEntry)()
-    Private countChanged As EventHandler
+    Private Event CountChanged As EventHandler
 
     Public Sub New()
         Controls.Add(list)
@@ -272,7 +272,7 @@ Public Class MainPanel
     End Function
 
     Public Sub AddCountChangedHandler(handler As EventHandler)
-        countChanged = DirectCast([Delegate].Combine(countChanged, handler), EventHandler)
+        AddHandler CountChanged, handler
     End Sub
 
     Public Sub AddEntry(entry As JournalEntry)
@@ -282,13 +282,13 @@ Public Class MainPanel
         End If
         entries.Add(entry)
         list.Items.Add(String.Format("{0:g}  {1}  {2}: {3}  {4}", entry.Time, entry.Level, entry.Source, entry.Title, entry.Text))
-        If countChanged IsNot Nothing Then countChanged(Me, EventArgs.Empty)
+        RaiseEvent CountChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Sub Clear()
         entries.Clear()
         list.Items.Clear()
-        If countChanged IsNot Nothing Then countChanged(Me, EventArgs.Empty)
+        RaiseEvent CountChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Sub LoadData(path As String)
