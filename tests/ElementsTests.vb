@@ -1,22 +1,13 @@
 Imports System.IO
-Imports System.Reflection
 Imports Microsoft.Win32
 
 Public Class ElementsTests
-    Private Shared Function Find(Of T As Control)(c As Control) As T()
-        Return c.Controls.OfType(Of T)().Concat(c.Controls.Cast(Of Control)().SelectMany(Function(x) Find(Of T)(x))).ToArray()
-    End Function
-
-    Private Shared Sub Raise(c As Control, method As String, args As EventArgs)
-        c.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {args})
-    End Sub
-
     Private Shared Sub Click(c As Control, text As String)
-        Raise(Find(Of Button)(c).First(Function(b) b.Text = text), "OnClick", EventArgs.Empty)
+        Agent.Raise(Agent.Find(Of Button)(c).First(Function(b) b.Text = text), "OnClick", EventArgs.Empty)
     End Sub
 
     Private Shared Function Element(Of T)(f As Form) As T
-        Return Agent.Field(Of ScanPage())(f, "scanPages").SelectMany(Function(p) p.Entries).SelectMany(Function(i) i.Host.GetElements()).OfType(Of T)().First()
+        Return Agent.Elements(f).OfType(Of T)().First()
     End Function
 
     Private Shared Sub Run(element As RunnableElement, start As Action)
@@ -30,13 +21,9 @@ Public Class ElementsTests
     End Sub
 
     Private Shared Function Pick(element As Control, item As String) As Object
-        Find(Of ComboBox)(element)(0).SelectedItem = item
+        Agent.Find(Of ComboBox)(element)(0).SelectedItem = item
         Return Nothing
     End Function
-
-    Private Shared Sub Follow(link As LinkLabel)
-        Raise(link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(link.Links(0)))
-    End Sub
 
     <Fact>
     Public Sub ChosenLanguageGivesItsCaptionsAtTheNextStart()
@@ -72,8 +59,8 @@ Public Class ElementsTests
         Dim file As String = Path.Combine(ProgramRun.NewHome(), "update.txt")
         IO.File.WriteAllText(file, newest & vbLf)
         Using run As New ProgramRun(settings:=New Dictionary(Of String, String) From {{"UpdateAddress", file}})
-            run.Agent.Post(Sub(f) Follow(Find(Of LinkLabel)(Element(Of WelcomeElement)(f))(1)))
-            Dim answer As Func(Of Form, Object) = Function(f) Find(Of Label)(Element(Of UpdateElement)(f))(0).Text
+            run.Agent.Post(Sub(f) Agent.Follow(Agent.Find(Of LinkLabel)(Element(Of WelcomeElement)(f))(1)))
+            Dim answer As Func(Of Form, Object) = Function(f) Agent.Find(Of Label)(Element(Of UpdateElement)(f))(0).Text
             ProgramRun.WaitFor(Function() CStr(run.Agent.Run(answer)) <> "", "the answer")
             Assert.Equal("5.1.0.0 / " & newest & ": " & said, run.Agent.Run(answer))
         End Using
@@ -84,7 +71,7 @@ Public Class ElementsTests
         Dim desktop As String = Path.Combine(ProgramRun.NewHome(), "Desktop")
         Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", desktop)
         Using run As New ProgramRun()
-            run.Agent.Post(Sub(f) Follow(Find(Of LinkLabel)(Element(Of WelcomeElement)(f))(2)))
+            run.Agent.Post(Sub(f) Agent.Follow(Agent.Find(Of LinkLabel)(Element(Of WelcomeElement)(f))(2)))
             ProgramRun.WaitFor(Function() File.Exists(Path.Combine(desktop, "Security.lnk")), "the shortcut")
         End Using
         Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Nothing)
@@ -93,7 +80,7 @@ Public Class ElementsTests
 
     <Fact>
     Public Sub WelcomeAndHeaderLinesTellProgramLicenceComputerAndUser()
-        Assert.Equal({"Security 5.1.0.0", StartupHelper.LicenceState(), "[1090]", "[1092]", "[1096]"}, Find(Of Label)(New WelcomeElement()).Select(Function(l) l.Text))
+        Assert.Equal({"Security 5.1.0.0", StartupHelper.LicenceState(), "[1090]", "[1092]", "[1096]"}, Agent.Find(Of Label)(New WelcomeElement()).Select(Function(l) l.Text))
         Dim header As String = New HeaderElement().Text
         For Each part As String In {Environment.MachineName, Environment.OSVersion.VersionString, Environment.UserName}
             Assert.Contains(part, header)
@@ -106,10 +93,10 @@ Public Class ElementsTests
             run.DeleteValue("Security", False)
         End Using
         Dim value As Func(Of Object) = Function() Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Run", "Security", Nothing)
-        Dim box As CheckBox = Find(Of CheckBox)(New InstallElement())(0)
+        Dim box As CheckBox = Agent.Find(Of CheckBox)(New InstallElement())(0)
         box.Checked = True
         Assert.Equal("""" & GetType(InstallElement).Assembly.Location & """", value())
-        Assert.True(Find(Of CheckBox)(New InstallElement())(0).Checked)
+        Assert.True(Agent.Find(Of CheckBox)(New InstallElement())(0).Checked)
         box.Checked = False
         Assert.Null(value())
     End Sub
@@ -139,7 +126,7 @@ Public Class ElementsTests
         element.LoadContent()
         Registry.CurrentUser.DeleteSubKey(key)
         Assert.False(element.RequiresLoading())
-        Find(Of ListBox)(element)(0).SelectedItem = name
+        Agent.Find(Of ListBox)(element)(0).SelectedItem = name
         Click(element, "Uninstall")
         Assert.True(File.Exists(marker))
     End Sub
@@ -155,7 +142,7 @@ Public Class ElementsTests
         EventJournal.Attach(panel)
         Dim cleaner As New ActionElementIn() With {.Folder = folder}
         Run(cleaner, AddressOf cleaner.StartRun)
-        Dim list As ListView = Find(Of ListView)(cleaner)(0)
+        Dim list As ListView = Agent.Find(Of ListView)(cleaner)(0)
         Assert.Equal(3, list.CheckedItems.Count)
         list.Items(Path.Combine(folder, "b")).Checked = False
         Run(cleaner, Sub() Click(cleaner, "Delete"))
@@ -163,7 +150,7 @@ Public Class ElementsTests
         Assert.Equal(1, panel.GetItemCount())
         Dim again As New ActionElementIa() With {.Folder = folder}
         Run(again, AddressOf again.StartRun)
-        Assert.False(Find(Of ListView)(again)(0).Items(0).Checked)
+        Assert.False(Agent.Find(Of ListView)(again)(0).Items(0).Checked)
     End Sub
 
     <Fact>

@@ -54,8 +54,7 @@ Public Class PagesTests
     End Sub
 
     Private Shared Function ClickUpdateLink(f As Form) As Object
-        Dim link As LinkLabel = Shown(f).GetElements()(0).Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.OfType(Of LinkLabel)()).ElementAt(1)
-        link.GetType().GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+        Agent.Follow(Agent.Find(Of LinkLabel)(Shown(f).GetElements()(0))(1))
         Return Agent.Field(Of RibbonControl)(f, "ribbonControl1").SelectedPage Is Page(f, 1) AndAlso Shown(f) Is Page(f, 1).Entries(3).Host
     End Function
 

@@ -156,17 +156,13 @@ Public Class Agent
     End Function
 
     Public Function HasButton(text As String) As Boolean
-        Return Dialogs().Any(Function(f) Buttons(f).Any(Function(b) b.Text.Replace("&", "") = text))
-    End Function
-
-    Private Shared Function Buttons(control As Control) As IEnumerable(Of Button)
-        Return control.Controls.OfType(Of Button)().Concat(control.Controls.Cast(Of Control)().SelectMany(Function(c) Buttons(c)))
+        Return Dialogs().Any(Function(f) Find(Of Button)(f).Any(Function(b) b.Text.Replace("&", "") = text))
     End Function
 
     ''' <summary>Clicks the button with that text on the newest dialog.</summary>
     Public Sub Answer(text As String)
         Dim dialog As Form = Dialogs().Last()
-        Dim button As Button = Buttons(dialog).First(Function(b) b.Text.Replace("&", "") = text)
+        Dim button As Button = Find(Of Button)(dialog).First(Function(b) b.Text.Replace("&", "") = text)
         dialog.BeginInvoke(New Action(AddressOf button.PerformClick))
     End Sub
 
@@ -174,6 +170,25 @@ Public Class Agent
     Public Sub Click(itemName As String)
         Dim form As Form = Main()
         form.BeginInvoke(New Action(AddressOf Field(Of DevExpress.XtraBars.BarItem)(form, itemName).PerformClick))
+    End Sub
+
+    ''' <summary>Every element of the main window's pages.</summary>
+    Public Shared Function Elements(form As Form) As IEnumerable(Of RunnableBase)
+        Return Field(Of ScanPage())(form, "scanPages").SelectMany(Function(p) p.Entries).SelectMany(Function(i) i.Host.GetElements())
+    End Function
+
+    ''' <summary>The controls of that type inside the control, at any depth.</summary>
+    Public Shared Function Find(Of T As Control)(control As Control) As T()
+        Return control.Controls.OfType(Of T)().Concat(control.Controls.Cast(Of Control)().SelectMany(Function(c) Find(Of T)(c))).ToArray()
+    End Function
+
+    ''' <summary>Raises the control's event through its protected On... method, as the user's action does.</summary>
+    Public Shared Sub Raise(control As Control, method As String, args As EventArgs)
+        control.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, {args})
+    End Sub
+
+    Public Shared Sub Follow(link As LinkLabel)
+        Raise(link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(link.Links(0)))
     End Sub
 
     ''' <summary>A private field of the form or of a control, such as a ribbon button of the main window.</summary>

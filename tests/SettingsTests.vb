@@ -1,15 +1,9 @@
-Imports System.Reflection
 Imports System.Threading
 Imports Microsoft.Win32
 
 Public Class SettingsTests
-    Private Shared Function All(control As Control) As IEnumerable(Of Control)
-        Return {control}.Concat(control.Controls.Cast(Of Control)().SelectMany(Function(c) All(c)))
-    End Function
-
     Private Shared Function Find(Of T As Control)(form As Form, owner As String, text As String) As T
-        Return Agent.Field(Of ScanPage())(form, "scanPages").SelectMany(Function(p) p.Entries).SelectMany(Function(i) i.Host.GetElements()).
-            SelectMany(Function(e) All(e)).OfType(Of T)().First(Function(c) (text = "" OrElse c.Text = text) AndAlso (owner = "" OrElse c.Parent.Controls(0).Text = owner))
+        Return Agent.Elements(form).SelectMany(Function(e) Agent.Find(Of T)(e)).First(Function(c) (text = "" OrElse c.Text = text) AndAlso (owner = "" OrElse c.Parent.Controls(0).Text = owner))
     End Function
 
     Private Shared Function ChangeAll(form As Form) As Object
@@ -84,8 +78,7 @@ Public Class SettingsTests
     End Sub
 
     Private Shared Sub ClickLink(form As Form)
-        Dim link As LinkLabel = Find(Of LinkLabel)(form, "", "[1114]")
-        GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+        Agent.Follow(Find(Of LinkLabel)(form, "", "[1114]"))
     End Sub
 
     <Fact>
