@@ -54,7 +54,7 @@ Public Class SettingsTests
             run.Agent.Run(AddressOf ChangeAll)
             run.Agent.Post(AddressOf Undo)
             AnswerDialog(run, "Yes")
-            Assert.Equal("0 0 0", run.Agent.Run(AddressOf Stored))
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(AddressOf Stored)) = "0 0 0", "the values from before the changes")
             Assert.Equal("False 0 False", run.Agent.Run(AddressOf Shown))
         End Using
     End Sub
