@@ -57,7 +57,7 @@ Public Class ProgramTests
             ProgramRun.WaitFor(Function() ErrorLog(run) <> "", "the error log")
             run.Dialog()
             run.Agent.Answer("OK")
-            ProgramRun.WaitFor(Function() run.Agent.HasButton("OK"), "the message after the command")
+            ProgramRun.WaitFor(Function() run.Agent.DialogText().Contains("[1062]"), "the message after the command")
             run.Agent.Answer("OK")
             Assert.Contains("SplashForm", run.Agent.FormsSeen())
             Assert.True(run.Agent.IsReady())
