@@ -31,15 +31,6 @@ Public Class DiskMonitorTests
         Return file
     End Function
 
-    Private Shared Function Texts(control As Control) As String
-        Return String.Join("|", control.Controls.Cast(Of Control)().SelectMany(Function(c) {c.Text, Texts(c)}).Where(Function(t) t <> ""))
-    End Function
-
-    Private Shared Function ErrorLog(run As ProgramRun) As String
-        Dim log As String = Path.Combine(run.Home, "config", "Security", "errors.log")
-        Return If(File.Exists(log), File.ReadAllText(log), "")
-    End Function
-
     Private Shared Sub WaitForPages(run As ProgramRun, smartEntries As Integer)
         ProgramRun.WaitFor(Function() CBool(run.Agent.Run(Function(f) Agent.Field(Of Boolean)(f, "pagesReady"))), "the disk pages")
         ProgramRun.WaitFor(Function() CInt(run.Agent.Run(Function(f) DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(0), ScanPage).Entries.Where(Function(e) e.Title = "[1045]").Count())) = smartEntries, "the SMART entries")
@@ -47,7 +38,7 @@ Public Class DiskMonitorTests
 
     <Fact>
     Public Sub EachPageOpensFromTheFirstPageAndTheWrongChecksumDiskHasNoSmartEntry()
-        Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/disks")))
+        Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", Nothing)
         Using run As New ProgramRun()
             WaitForPages(run, 2)
             Dim opened As String = CStr(run.Agent.Run(Function(f)
@@ -60,7 +51,7 @@ Public Class DiskMonitorTests
             Dim drives As Integer = DriveInfo.GetDrives().Count(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady)
             Assert.EndsWith(String.Concat(Enumerable.Repeat(",[1036]", drives)) & ",[1038],,[1041],[1041],[1043],[1045],[1045]", opened)
             Threading.Thread.Sleep(1500)
-            Assert.Equal("", ErrorLog(run))
+            Assert.Equal("", run.ErrorLog())
         End Using
     End Sub
 
@@ -69,15 +60,15 @@ Public Class DiskMonitorTests
         Dim snapshot As DiskSnapshot = New SnapshotProvider().GetSnapshot()
         Dim drives As DriveInfo() = DriveInfo.GetDrives().Where(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady).ToArray()
         Assert.Equal(drives.Select(Function(d) d.Name & d.TotalSize), snapshot.Disks().Select(Function(d) d.Name & d.TotalSize))
-        Assert.Contains(FormatSize(drives(0).TotalSize), Texts(New DiskPage(snapshot, 0)))
-        Assert.Contains("Drives|" & drives.Length & "|Total size|" & FormatSize(drives.Sum(Function(d) d.TotalSize)), Texts(New SummaryPage(snapshot)))
+        Assert.Contains(FormatSize(drives(0).TotalSize), Agent.Texts(New DiskPage(snapshot, 0)))
+        Assert.Contains("Drives" & vbLf & drives.Length & vbLf & "Total size" & vbLf & FormatSize(drives.Sum(Function(d) d.TotalSize)), Agent.Texts(New SummaryPage(snapshot)))
     End Sub
 
     <Fact>
     Public Sub HealthPageNamesAttributesAtOrBelowTheirThreshold()
         MakeDisk("a", 11)
         MakeDisk("b", 10)
-        Assert.Contains("a: Good" & Environment.NewLine & "b: Failing: 5 (10 <= 10)", Texts(New HealthPage(New SnapshotProvider().GetSnapshot()).GetElements()(0)))
+        Assert.Contains("a: Good" & Environment.NewLine & "b: Failing: 5 (10 <= 10)", Agent.Texts(New HealthPage(New SnapshotProvider().GetSnapshot()).GetElements()(0)))
     End Sub
 
     <Fact>
@@ -115,7 +106,7 @@ Public Class DiskMonitorTests
         Using run As New ProgramRun()
             WaitForPages(run, 1)
             MakeDisk("c", 9)
-            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(Function(f) Texts(Agent.Field(Of HealthPage)(f, "healthView").GetElements()(0)))).Contains("c: Failing: 5 (9 <= 10)"), "the health page")
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(Function(f) Agent.Texts(Agent.Field(Of HealthPage)(f, "healthView").GetElements()(0)))).Contains("c: Failing: 5 (9 <= 10)"), "the health page")
             Assert.Contains("5|9|9|10|3", CStr(run.Agent.Run(Function(f) String.Join(",", Agent.Field(Of AttributePage)(f, "attributeView").Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))))))
         End Using
     End Sub
@@ -127,7 +118,7 @@ Public Class DiskMonitorTests
         reader.Init()
         Dim element As New SmartRunnable(reader, 0)
         element.LoadContent()
-        Assert.Contains("d: Good", Texts(element))
+        Assert.Contains("d: Good", Agent.Texts(element))
         MakeDisk("d", checksumOff:=1)
         Dim stopped As Boolean
         AddHandler element.Stopped, Sub() stopped = True
@@ -136,6 +127,6 @@ Public Class DiskMonitorTests
                                Application.DoEvents()
                                Return stopped
                            End Function, "the check")
-        Assert.Contains("d: Checksum error", Texts(element))
+        Assert.Contains("d: Checksum error", Agent.Texts(element))
     End Sub
 End Class

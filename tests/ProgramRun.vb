@@ -58,6 +58,12 @@ Public NotInheritable Class ProgramRun
         Loop
     End Sub
 
+    ''' <summary>The program's error log, or "" while there is none.</summary>
+    Public Function ErrorLog() As String
+        Dim log As String = Path.Combine(Home, "config", "Security", "errors.log")
+        Return If(File.Exists(log), File.ReadAllText(log), "")
+    End Function
+
     ''' <summary>Waits for a dialog and gives back its texts.</summary>
     Public Function Dialog() As String
         WaitFor(Function() Agent.DialogText() <> "", "a dialog")
@@ -150,7 +156,8 @@ Public Class Agent
         Return String.Join(vbLf, Dialogs().Select(Function(f) Texts(f)))
     End Function
 
-    Private Shared Function Texts(control As Control) As String
+    ''' <summary>The texts of the control and of those inside it, a line each, message boxes' messages too.</summary>
+    Public Shared Function Texts(control As Control) As String
         Dim message As FieldInfo = control.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
         Return String.Join(vbLf, {control.Text, If(message Is Nothing, "", CStr(message.GetValue(control)))}.Concat(control.Controls.Cast(Of Control)().Select(Function(c) Texts(c))).Where(Function(t) t <> ""))
     End Function

@@ -3,11 +3,6 @@ Imports DevExpress.XtraBars
 Imports DevExpress.XtraBars.Docking
 
 Public Class ProgramTests
-    Private Shared Function ErrorLog(run As ProgramRun) As String
-        Dim log As String = Path.Combine(run.Home, "config", "Security", "errors.log")
-        Return If(File.Exists(log), File.ReadAllText(log), "")
-    End Function
-
     <Fact>
     Public Sub StartShowsTheSplashThenTheMainWindowWithSixPagesAndClosesWithoutError()
         Using run As New ProgramRun()
@@ -15,7 +10,7 @@ Public Class ProgramTests
             Assert.Equal(6, CInt(run.Agent.Run(Function(f) Agent.Field(Of Ribbon.RibbonControl)(f, "ribbonControl1").Pages.Count)))
             run.Close()
             Assert.True(run.Ended)
-            Assert.Equal("", ErrorLog(run))
+            Assert.Equal("", run.ErrorLog())
         End Using
     End Sub
 
@@ -54,7 +49,7 @@ Public Class ProgramTests
             run.Agent.Click("btUnhideSelected")
             run.Dialog()
             run.Agent.Answer("Yes")
-            ProgramRun.WaitFor(Function() ErrorLog(run) <> "", "the error log")
+            ProgramRun.WaitFor(Function() run.ErrorLog() <> "", "the error log")
             run.Dialog()
             run.Agent.Answer("OK")
             ProgramRun.WaitFor(Function() run.Agent.DialogText().Contains("[1062]"), "the message after the command")
