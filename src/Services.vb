@@ -349,9 +349,8 @@ Public Class AboutForm
     End Sub
 
     Private Shared Function Describe() As String
-        Dim program As Assembly = GetType(AboutForm).Assembly
-        Dim copyright As AssemblyCopyrightAttribute = program.GetCustomAttribute(Of AssemblyCopyrightAttribute)()
-        Return String.Format("{0} {1}{2}{3}{2}{4}", program.GetName().Name, program.GetName().Version, Environment.NewLine,
+        Dim copyright As AssemblyCopyrightAttribute = GetType(AboutForm).Assembly.GetCustomAttribute(Of AssemblyCopyrightAttribute)()
+        Return String.Format("{0} {1}{2}{3}{2}{4}", ThisProgram.Name, ThisProgram.Version, Environment.NewLine,
                              If(copyright Is Nothing, "", copyright.Copyright), StartupHelper.LicenceState())
     End Function
 End Class
