@@ -43,10 +43,22 @@ Public NotInheritable Class ProgramRun
         Dim setup As New AppDomainSetup() With {.ApplicationBase = Path.GetDirectoryName(exe), .ConfigurationFile = configPath}
         Dim domain As AppDomain = AppDomain.CreateDomain("program", Nothing, setup)
         Agent = DirectCast(domain.CreateInstanceAndUnwrap(GetType(Agent).Assembly.FullName, GetType(Agent).FullName), Agent)
-        thread = New Thread(Sub() domain.ExecuteAssembly(exe))
+        Dim failure As Exception = Nothing
+        thread = New Thread(Sub()
+                                Try
+                                    domain.ExecuteAssembly(exe)
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                            End Sub)
         thread.SetApartmentState(ApartmentState.STA)
         thread.Start()
-        WaitFor(Function() Agent.IsReady(), "the main window")
+        Try
+            WaitFor(Function() Not thread.IsAlive OrElse Agent.IsReady(), "the main window")
+        Catch ex As TimeoutException
+            Throw New TimeoutException(ex.Message & "; forms shown: " & String.Join(",", Agent.FormsSeen()) & "; dialogs: " & Agent.DialogText())
+        End Try
+        If failure IsNot Nothing Then Throw New InvalidOperationException("the program stopped", failure)
     End Sub
 
     ''' <summary>Waits until the condition holds, failing the test after 30 seconds.</summary>
