@@ -116,7 +116,7 @@ Public Class Agent
     Public Sub New()
         Dim watcher As New Thread(Sub()
                                       Do
-                                          Dim names As String() = Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Visible).Select(Function(f) f.GetType().Name).ToArray()
+                                          Dim names As String() = OpenForms().Where(Function(f) f.Visible).Select(Function(f) f.GetType().Name).ToArray()
                                           SyncLock seen
                                               seen.UnionWith(names)
                                           End SyncLock
@@ -138,12 +138,22 @@ Public Class Agent
         Return Nothing
     End Function
 
+    ''' <summary>The open forms; the UI thread may change the list while another thread reads it, so the read is tried again.</summary>
+    Private Shared Function OpenForms() As Form()
+        Do
+            Try
+                Return Application.OpenForms.Cast(Of Form)().ToArray()
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Function
+
     Private Shared Function Main() As Form
-        Return Application.OpenForms.OfType(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MainForm")
+        Return OpenForms().FirstOrDefault(Function(f) f.GetType().Name = "MainForm")
     End Function
 
     Private Shared Function Dialogs() As Form()
-        Return Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).ToArray()
+        Return OpenForms().Where(Function(f) f.Visible AndAlso f.Modal).ToArray()
     End Function
 
     Public Function IsReady() As Boolean
