@@ -58,25 +58,16 @@ Namespace DevExpress.XtraBars
     Public Enum BarItemVisibility
         Always
         Never
-        OnlyInCustomizing
-        OnlyInRuntime
     End Enum
     Public Enum BarItemLinkAlignment
-        [Default]
-        Left
         Right
     End Enum
     Public Enum MenuDrawMode
-        [Default]
         LargeImagesText
     End Enum
 
     Public Class ItemClickEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Item As BarItem
-        Public Sub New(item As BarItem)
-            Me.Item = item
-        End Sub
     End Class
 
     Public Class BarManagerCategory
@@ -152,7 +143,7 @@ Namespace DevExpress.XtraBars
         End Property
 
         Public Sub PerformClick()
-            RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me))
+            RaiseEvent ItemClick(Me, New ItemClickEventArgs())
         End Sub
 
         ''' <summary>Makes a new button that shows this item.</summary>
@@ -254,20 +245,15 @@ End Namespace
 
 Namespace DevExpress.XtraBars.Ribbon
     Public Enum RibbonItemStyles
-        [Default]
         Large
     End Enum
     Public Enum ShowPageHeadersMode
-        [Default]
-        Show
         Hide
     End Enum
     Public Enum RibbonControlColorScheme
-        [Default]
         Green
     End Enum
     Public Enum RibbonControlStyle
-        [Default]
         Office2010
     End Enum
 
@@ -428,12 +414,7 @@ End Namespace
 
 Namespace DevExpress.XtraBars.Docking
     Public Enum DockingStyle
-        Float
-        Top
         Bottom
-        Left
-        Right
-        Fill
     End Enum
     Public Enum DockVisibility
         Visible
