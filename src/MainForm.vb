@@ -551,9 +551,9 @@ Partial Friend NotInheritable Class MainForm
         If Me.WindowState <> FormWindowState.Minimized Then
             AppStateManager.SetValue(Of FormWindowState)(StringDecoder.Decode("", 2), Me.WindowState)
         End If
-        AppStateManager.SetValue(Of DockVisibility)(MainDockPanelStateName, Me.dockPanel1.Visibility)
-        AppStateManager.SetValue(Of Integer)(MainDockPanelWidth, Me.dockPanel1.Size.Width)
-        AppStateManager.SetValue(Of Integer)(MainDockPanelHeight, Me.dockPanel1.Size.Height)
+        AppStateManager.SetValue(Of DockVisibility)(StringDecoder.Decode("", 5), Me.dockPanel1.Visibility)
+        AppStateManager.SetValue(Of Integer)(StringDecoder.Decode("", 6), Me.dockPanel1.Size.Width)
+        AppStateManager.SetValue(Of Integer)(StringDecoder.Decode("", 7), Me.dockPanel1.Size.Height)
         AppStateManager.Save()
     End Sub
 

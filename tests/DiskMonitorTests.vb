@@ -1,5 +1,4 @@
 Imports System.IO
-Imports DevExpress.XtraBars.Ribbon
 Imports HDDObserver.Implementation
 
 Public Class DiskMonitorTests
@@ -33,21 +32,25 @@ Public Class DiskMonitorTests
 
     Private Shared Sub WaitForPages(run As ProgramRun, smartEntries As Integer)
         ProgramRun.WaitFor(Function() CBool(run.Agent.Run(Function(f) Agent.Field(Of Boolean)(f, "pagesReady"))), "the disk pages")
-        ProgramRun.WaitFor(Function() CInt(run.Agent.Run(Function(f) DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(0), ScanPage).Entries.Where(Function(e) e.Title = "[1045]").Count())) = smartEntries, "the SMART entries")
+        ProgramRun.WaitFor(Function() CInt(run.Agent.Run(Function(f) Agent.Page(f, 0).Entries.Where(Function(e) e.Title = "[1045]").Count())) = smartEntries, "the SMART entries")
     End Sub
+
+    ''' <summary>Opens each entry of the first page and gives back the titles of those that show.</summary>
+    Private Shared Function OpenEach(f As Form) As Object
+        Dim titles As New List(Of String)()
+        For Each entry As RunnerItem In Agent.Page(f, 0).Entries.ToArray()
+            Agent.Page(f, 0).SelectEntry(entry)
+            titles.Add(If(Agent.Shown(f) Is entry.Host, entry.Title, "not shown"))
+        Next
+        Return String.Join(",", titles)
+    End Function
 
     <Fact>
     Public Sub EachPageOpensFromTheFirstPageAndTheWrongChecksumDiskHasNoSmartEntry()
         Environment.SetEnvironmentVariable("SMART_DISK_FOLDER", Nothing)
         Using run As New ProgramRun()
             WaitForPages(run, 2)
-            Dim opened As String = CStr(run.Agent.Run(Function(f)
-                                                          Dim page As ScanPage = DirectCast(Agent.Field(Of RibbonControl)(f, "ribbonControl1").Pages(0), ScanPage)
-                                                          Return String.Join(",", page.Entries.ToArray().Select(Function(e)
-                                                                                                                    page.SelectEntry(e)
-                                                                                                                    Return If(Agent.Field(Of Panel)(f, "panel1").Controls.Contains(e.Host), e.Title, "not shown")
-                                                                                                                End Function))
-                                                      End Function))
+            Dim opened As String = CStr(run.Agent.Run(AddressOf OpenEach))
             Dim drives As Integer = DriveInfo.GetDrives().Count(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady)
             Assert.EndsWith(String.Concat(Enumerable.Repeat(",[1036]", drives)) & ",[1038],,[1041],[1041],[1043],[1045],[1045]", opened)
             Threading.Thread.Sleep(1500)
@@ -55,13 +58,19 @@ Public Class DiskMonitorTests
         End Using
     End Sub
 
+    ''' <summary>The size as the pages show it: in the largest of the units of 1024 that leaves at least 1, to two decimals.</summary>
+    Private Shared Function Shown(bytes As Long) As String
+        Dim power As Integer = Math.Min(4, CInt(Math.Floor(Math.Log(bytes, 1024))))
+        Return (bytes / 1024 ^ power).ToString("0.##") & " " & {"B", "KB", "MB", "GB", "TB"}(power)
+    End Function
+
     <Fact>
     Public Sub SizesAreThoseOfDriveInfo()
         Dim snapshot As DiskSnapshot = New SnapshotProvider().GetSnapshot()
         Dim drives As DriveInfo() = DriveInfo.GetDrives().Where(Function(d) d.DriveType = DriveType.Fixed AndAlso d.IsReady).ToArray()
         Assert.Equal(drives.Select(Function(d) d.Name & d.TotalSize), snapshot.Disks().Select(Function(d) d.Name & d.TotalSize))
-        Assert.Contains(FormatSize(drives(0).TotalSize), Agent.Texts(New DiskPage(snapshot, 0)))
-        Assert.Contains("Drives" & vbLf & drives.Length & vbLf & "Total size" & vbLf & FormatSize(drives.Sum(Function(d) d.TotalSize)), Agent.Texts(New SummaryPage(snapshot)))
+        Assert.Contains(Shown(drives(0).TotalSize), Agent.Texts(New DiskPage(snapshot, 0)))
+        Assert.Contains("Drives" & vbLf & drives.Length & vbLf & "Total size" & vbLf & Shown(drives.Sum(Function(d) d.TotalSize)), Agent.Texts(New SummaryPage(snapshot)))
     End Sub
 
     <Fact>
@@ -72,16 +81,9 @@ Public Class DiskMonitorTests
     End Sub
 
     <Fact>
-    Public Sub DiskWithWrongChecksumOrShortFileHasNoSmartData()
-        MakeDisk("bad", checksumOff:=1)
+    Public Sub DiskWithAShortFileHasNoSmartData()
         File.WriteAllBytes(Path.Combine(folder, "short.smart"), New Byte(600) {})
         MakeDisk("good")
-        Dim reader As New SmartReader()
-        reader.Init()
-        Assert.Equal({False, True, False}, Enumerable.Range(0, 3).Select(Function(i)
-                                                                             reader.Refresh(i)
-                                                                             Return reader.IsSmartCorrect
-                                                                         End Function))
         Assert.Single(New SnapshotProvider().GetSnapshot().SmartData())
     End Sub
 

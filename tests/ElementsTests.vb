@@ -10,44 +10,24 @@ Public Class ElementsTests
         Return Agent.Elements(f).OfType(Of T)().First()
     End Function
 
-    Private Shared Sub Run(element As RunnableElement, start As Action)
-        Dim done As Boolean
-        AddHandler element.Stopped, Sub() done = True
-        start()
-        ProgramRun.WaitFor(Function()
-                               Application.DoEvents()
-                               Return done
-                           End Function, "the run")
-    End Sub
-
     Private Shared Function Pick(element As Control, item As String) As Object
         Agent.Find(Of ComboBox)(element)(0).SelectedItem = item
         Return Nothing
     End Function
 
     <Fact>
-    Public Sub ChosenLanguageGivesItsCaptionsAtTheNextStart()
+    Public Sub ChosenLanguageAndThemeShowAtTheNextStart()
         Dim home As String = ProgramRun.NewHome()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(home, "config", "Security", "Languages")).FullName
-        File.WriteAllLines(Path.Combine(folder, "test.lng"), {"1084=Start", "1085=Welcome"})
+        File.WriteAllLines(Path.Combine(folder, "test.lng"), {"1084=Start", "no id", "1085=Wel=come"})
         Using run As New ProgramRun(home)
-            Assert.Equal("[1084]", run.Agent.Run(Function(f) Agent.Field(Of ScanPage())(f, "scanPages")(0).Text))
+            Assert.Equal("[1084]", run.Agent.Run(Function(f) Agent.Page(f, 0).Text))
             run.Agent.Run(Function(f) Pick(Element(Of LanguageElement)(f), "test"))
-            run.Close()
-        End Using
-        Using run As New ProgramRun(home)
-            Assert.Equal("Start Welcome", run.Agent.Run(Function(f) Agent.Field(Of ScanPage())(f, "scanPages")(0).Text & " " & Agent.Field(Of ScanPage())(f, "scanPages")(0).MenuButtons(0).Caption))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ThemeColourShowsOnTheMainPanelAtTheNextStart()
-        Dim home As String = ProgramRun.NewHome()
-        Using run As New ProgramRun(home)
             run.Agent.Run(Function(f) Pick(Element(Of ThemeElement)(f), "Honeydew"))
             run.Close()
         End Using
         Using run As New ProgramRun(home)
+            Assert.Equal("Start Wel=come", run.Agent.Run(Function(f) Agent.Page(f, 0).Text & " " & Agent.Page(f, 0).MenuButtons(0).Caption))
             Assert.Equal(Color.Honeydew.ToArgb(), run.Agent.Run(Function(f) Agent.Field(Of Panel)(f, "panel1").BackColor.ToArgb()))
         End Using
     End Sub
@@ -55,11 +35,11 @@ Public Class ElementsTests
     <Theory>
     <InlineData("9.0.1", "update available")>
     <InlineData("5.0", "up to date")>
-    Public Sub WelcomeLinkChecksTheUpdateFile(newest As String, said As String)
+    Public Sub UpdateCheckSaysWhetherTheUpdateFileIsNewer(newest As String, said As String)
         Dim file As String = Path.Combine(ProgramRun.NewHome(), "update.txt")
         IO.File.WriteAllText(file, newest & vbLf)
-        Using run As New ProgramRun(settings:=New Dictionary(Of String, String) From {{"UpdateAddress", file}})
-            run.Agent.Post(Sub(f) Agent.Follow(Agent.Find(Of LinkLabel)(Element(Of WelcomeElement)(f))(1)))
+        Using run As New ProgramRun(setting:="UpdateAddress=" & file)
+            run.Agent.Post(Sub(f) Click(Element(Of UpdateElement)(f), "Check"))
             Dim answer As Func(Of Form, Object) = Function(f) Agent.Find(Of Label)(Element(Of UpdateElement)(f))(0).Text
             ProgramRun.WaitFor(Function() CStr(run.Agent.Run(answer)) <> "", "the answer")
             Assert.Equal("5.1.0.0 / " & newest & ": " & said, run.Agent.Run(answer))
@@ -79,88 +59,105 @@ Public Class ElementsTests
     End Sub
 
     <Fact>
-    Public Sub WelcomeAndHeaderLinesTellProgramLicenceComputerAndUser()
-        Assert.Equal({"Security 5.1.0.0", StartupHelper.LicenceState(), "[1090]", "[1092]", "[1096]"}, Agent.Find(Of Label)(New WelcomeElement()).Select(Function(l) l.Text))
-        Dim header As String = New HeaderElement().Text
-        For Each part As String In {Environment.MachineName, Environment.OSVersion.VersionString, Environment.UserName}
-            Assert.Contains(part, header)
-        Next
+    Public Sub AboutWelcomeAndHeaderLinesTellProgramLicenceComputerAndUser()
+        Using run As New ProgramRun()
+            Assert.Equal({"Security 5.1.0.0", "Trial: 30 days left", "[1090]", "[1092]", "[1096]"}, run.Agent.Run(Function(f) Agent.Find(Of Label)(Element(Of WelcomeElement)(f)).Select(Function(l) l.Text).ToArray()))
+            Dim header As String = CStr(run.Agent.Run(Function(f) Agent.Elements(f).SelectMany(Function(e) Agent.Find(Of HeaderElement)(e)).First().Text))
+            For Each part As String In {Environment.MachineName, Environment.OSVersion.VersionString, Environment.UserName}
+                Assert.Contains(part, header)
+            Next
+            run.Agent.Click("btRestoreLastHidden")
+            Dim about As String = run.Dialog()
+            Assert.Contains("Security 5.1.0.0", about)
+            Assert.Contains("Trial: 30 days left", about)
+            run.Agent.Answer("OK")
+        End Using
     End Sub
+
+    Private Shared Function StartAtLogon(f As Form, checked As Boolean) As Object
+        Agent.Find(Of CheckBox)(Agent.Open(Of InstallElement)(f, 1, 0))(0).Checked = checked
+        Return Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Run", "Security", Nothing)
+    End Function
 
     <Fact>
     Public Sub RunValueIsSetAndCleared()
         Using run As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Run")
             run.DeleteValue("Security", False)
         End Using
-        Dim value As Func(Of Object) = Function() Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Run", "Security", Nothing)
-        Dim box As CheckBox = Agent.Find(Of CheckBox)(New InstallElement())(0)
-        box.Checked = True
-        Assert.Equal("""" & GetType(InstallElement).Assembly.Location & """", value())
-        Assert.True(Agent.Find(Of CheckBox)(New InstallElement())(0).Checked)
-        box.Checked = False
-        Assert.Null(value())
+        Using run As New ProgramRun()
+            Assert.Equal("""" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Security.exe") & """", run.Agent.Run(Function(f) StartAtLogon(f, True)))
+            Assert.Null(run.Agent.Run(Function(f) StartAtLogon(f, False)))
+        End Using
     End Sub
+
+    Private Shared Function ClearHistory(f As Form) As Object
+        EventJournal.Write(New JournalEntry("test", JournalLevel.Error, "title", "text"))
+        File.WriteAllText(ErrorReporter.LogPath, "error")
+        Click(Agent.Open(Of PrivacyElement)(f, 1, 4), "Clear")
+        Return Agent.Field(Of MainPanel)(f, "dashboardDockResult").GetItemCount()
+    End Function
 
     <Fact>
     Public Sub PrivacyClearEmptiesTheDashboardAndTheErrorLog()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ProgramRun.NewHome())
-        Dim panel As New MainPanel()
-        EventJournal.Attach(panel)
-        EventJournal.Write(New JournalEntry("test", JournalLevel.Error, "title", "text"))
-        File.WriteAllText(ErrorReporter.LogPath, "error")
-        Click(New PrivacyElement(), "Clear")
-        Assert.Equal(0, panel.GetItemCount())
-        Assert.False(File.Exists(ErrorReporter.LogPath))
+        Using run As New ProgramRun()
+            Assert.Equal(0, run.Agent.Run(AddressOf ClearHistory))
+            Assert.Equal("", run.ErrorLog())
+        End Using
     End Sub
+
+    Private Shared Function Uninstall(f As Form) As Object
+        Dim key As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall\security-test"
+        Using entry As RegistryKey = Registry.CurrentUser.CreateSubKey(key)
+            entry.SetValue("DisplayName", "security-test")
+            entry.SetValue("UninstallString", "touch " & Path.Combine(Environment.GetEnvironmentVariable("HOME"), "uninstalled"))
+        End Using
+        Dim element As InstallerElement = Agent.Open(Of InstallerElement)(f, 3, 0)
+        Registry.CurrentUser.DeleteSubKey(key)
+        Agent.Find(Of ListBox)(element)(0).SelectedItem = "security-test"
+        Click(element, "Uninstall")
+        Return Nothing
+    End Function
 
     <Fact>
     Public Sub InstalledProgramIsListedAndItsUninstallCommandRun()
-        Dim name As String = "test-" & Guid.NewGuid().ToString("N"), key As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall\" & name
-        Dim marker As String = Path.Combine(ProgramRun.NewHome(), "uninstalled")
-        Using entry As RegistryKey = Registry.CurrentUser.CreateSubKey(key)
-            entry.SetValue("DisplayName", name)
-            entry.SetValue("UninstallString", "touch " & marker)
+        Using run As New ProgramRun()
+            run.Agent.Run(AddressOf Uninstall)
+            Assert.True(File.Exists(Path.Combine(run.Home, "uninstalled")))
         End Using
-        Dim element As New InstallerElement()
-        Assert.True(element.RequiresLoading())
-        element.LoadContent()
-        Registry.CurrentUser.DeleteSubKey(key)
-        Assert.False(element.RequiresLoading())
-        Agent.Find(Of ListBox)(element)(0).SelectedItem = name
-        Click(element, "Uninstall")
-        Assert.True(File.Exists(marker))
     End Sub
+
+    ''' <summary>Opens the cleaner, points it at the home's folder clean and starts its scan.</summary>
+    Private Shared Function Scan(Of T As CleanerElement)(f As Form, page As Integer, entry As Integer) As Object
+        Dim cleaner As T = Agent.Open(Of T)(f, page, entry)
+        cleaner.Folder = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "clean")
+        Click(cleaner, "Scan")
+        Return Nothing
+    End Function
+
+    Private Shared Function Listed(f As Form) As Object
+        Return String.Join(" ", Agent.Find(Of ListView)(Agent.Shown(f))(0).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & If(i.Checked, "+", "-")).OrderBy(Function(t) t))
+    End Function
+
+    Private Shared Function DeleteAllButB(f As Form) As Object
+        Agent.Find(Of ListView)(Agent.Shown(f))(0).Items(Path.Combine(Environment.GetEnvironmentVariable("HOME"), "clean", "b")).Checked = False
+        Click(Agent.Shown(f), "Delete")
+        Return Nothing
+    End Function
 
     <Fact>
     Public Sub CleanerDeletesTheCheckedFilesAndTheUncheckedOneStaysUnchecked()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ProgramRun.NewHome())
-        Dim folder As String = ProgramRun.NewHome()
-        For Each file As String In {"a", "b", "c"}
-            IO.File.WriteAllText(Path.Combine(folder, file), file)
-        Next
-        Dim panel As New MainPanel()
-        EventJournal.Attach(panel)
-        Dim cleaner As New ActionElementIn() With {.Folder = folder}
-        Run(cleaner, AddressOf cleaner.StartRun)
-        Dim list As ListView = Agent.Find(Of ListView)(cleaner)(0)
-        Assert.Equal(3, list.CheckedItems.Count)
-        list.Items(Path.Combine(folder, "b")).Checked = False
-        Run(cleaner, Sub() Click(cleaner, "Delete"))
-        Assert.Equal({"b"}, Directory.GetFiles(folder).Select(AddressOf Path.GetFileName))
-        Assert.Equal(1, panel.GetItemCount())
-        Dim again As New ActionElementIa() With {.Folder = folder}
-        Run(again, AddressOf again.StartRun)
-        Assert.False(Agent.Find(Of ListView)(again)(0).Items(0).Checked)
-    End Sub
-
-    <Fact>
-    Public Sub TrGivesTheLanguagesTextElseTheTextElseTheIdInBrackets()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ProgramRun.NewHome())
-        Directory.CreateDirectory(Localizator.SG.Folder)
-        File.WriteAllLines(Path.Combine(Localizator.SG.Folder, "x.lng"), {"7=seven", "no id", "8=a=b"})
-        Localizator.SG.Load("x")
-        Assert.Equal({"seven", "a=b", "given", "[9]"}, {Localizator.SG.Tr("given", 7), Localizator.SG.Tr("", 8), Localizator.SG.Tr("given", 9), Localizator.SG.Tr("", 9)})
-        Localizator.SG.Load("missing")
-        Assert.Equal("[7]", Localizator.SG.Tr("", 7))
+        Using run As New ProgramRun()
+            Dim folder As String = Directory.CreateDirectory(Path.Combine(run.Home, "clean")).FullName
+            For Each file As String In {"a", "b", "c"}
+                IO.File.WriteAllText(Path.Combine(folder, file), file)
+            Next
+            run.Agent.Run(Function(f) Scan(Of ActionElementIn)(f, 3, 3))
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(AddressOf Listed)) = "a+ b+ c+", "the scan")
+            run.Agent.Run(AddressOf DeleteAllButB)
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(AddressOf Listed)) = "b-", "the scan after deleting")
+            Assert.Equal(1, run.Agent.Run(Function(f) Agent.Field(Of MainPanel)(f, "dashboardDockResult").GetItemCount()))
+            run.Agent.Run(Function(f) Scan(Of ActionElementIa)(f, 5, 2))
+            ProgramRun.WaitFor(Function() CStr(run.Agent.Run(AddressOf Listed)) = "b-", "the other cleaner's scan")
+        End Using
     End Sub
 End Class

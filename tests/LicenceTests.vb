@@ -51,14 +51,4 @@ Public Class LicenceTests
             ProgramRun.WaitFor(Function() run.Ended, "the end")
         End Using
     End Sub
-
-    <Fact>
-    Public Sub ClosingDuringTheTrialShowsTheWarning()
-        Using run As New ProgramRun()
-            run.Agent.Post(Sub(f) f.Close())
-            Assert.Contains("[1058]", run.Dialog())
-            run.Agent.Answer("OK")
-            ProgramRun.WaitFor(Function() run.Ended, "the end")
-        End Using
-    End Sub
 End Class

@@ -4,28 +4,22 @@ Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>
-''' Starts the built program in an application domain of its own, through its Sub Main, with its own user folders and
-''' settings, and runs steps on its UI thread.
-''' </summary>
+''' <summary>Starts the built program through its Sub Main in an application domain and a home of its own.</summary>
 Public NotInheritable Class ProgramRun
     Implements IDisposable
     Public ReadOnly Home As String
     Public ReadOnly Agent As Agent
     Private ReadOnly thread As Thread
 
-    ''' <summary>Makes a new home with its own user folders, for a run or for several runs that follow each other.</summary>
+    ''' <summary>A new home with its own user folders, without the program's registry key, whose files don't follow HOME.</summary>
     Public Shared Function NewHome() As String
+        Dim key As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "registry", "CurrentUser", "software", "security")
+        If Directory.Exists(key) Then Directory.Delete(key, True)
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "security-test-" & Guid.NewGuid().ToString("N"))).FullName
     End Function
 
-    ''' <summary>Starts the program and waits for its main window; settings are App.config's appSettings to change.</summary>
-    Public Sub New(Optional home As String = Nothing, Optional settings As Dictionary(Of String, String) = Nothing)
-        If home Is Nothing Then
-            ' The registry's files don't follow HOME: a new home starts without the program's key.
-            Dim key As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "registry", "CurrentUser", "software", "security")
-            If Directory.Exists(key) Then Directory.Delete(key, True)
-        End If
+    ''' <summary>Starts the program and waits for its main window; setting is "key=value" of App.config's appSettings.</summary>
+    Public Sub New(Optional home As String = Nothing, Optional setting As String = "")
         Me.Home = If(home, NewHome())
         Environment.SetEnvironmentVariable("HOME", Me.Home)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Me.Home, "config"))
@@ -35,9 +29,8 @@ Public NotInheritable Class ProgramRun
         End If
         Dim exe As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(Agent).Assembly.CodeBase).LocalPath), "Security.exe")
         Dim config As XDocument = XDocument.Load(exe & ".config")
-        For Each pair As KeyValuePair(Of String, String) In If(settings, New Dictionary(Of String, String)())
-            config.Descendants("add").First(Function(e) e.Attribute("key").Value = pair.Key).SetAttributeValue("value", pair.Value)
-        Next
+        Dim pair As String() = setting.Split({"="c}, 2)
+        If pair.Length = 2 Then config.Descendants("add").First(Function(e) e.Attribute("key").Value = pair(0)).SetAttributeValue("value", pair(1))
         Dim configPath As String = Path.Combine(Me.Home, "app.config")
         config.Save(configPath)
         Dim setup As New AppDomainSetup() With {.ApplicationBase = Path.GetDirectoryName(exe), .ConfigurationFile = configPath}
@@ -53,11 +46,7 @@ Public NotInheritable Class ProgramRun
                             End Sub)
         thread.SetApartmentState(ApartmentState.STA)
         thread.Start()
-        Try
-            WaitFor(Function() Not thread.IsAlive OrElse Agent.IsReady(), "the main window")
-        Catch ex As TimeoutException
-            Throw New TimeoutException(ex.Message & "; forms shown: " & String.Join(",", Agent.FormsSeen()) & "; dialogs: " & Agent.DialogText())
-        End Try
+        WaitFor(Function() Not thread.IsAlive OrElse Agent.IsReady(), "the main window")
         If failure IsNot Nothing Then Throw New InvalidOperationException("the program stopped", failure)
     End Sub
 
@@ -89,11 +78,13 @@ Public NotInheritable Class ProgramRun
         End Get
     End Property
 
-    ''' <summary>Closes the main window, answering each question with the answer given, and waits for the end.</summary>
+    ''' <summary>Closes the main window once no dialog is open, answering each question, and fails unless the program ends.</summary>
     Public Sub Close(Optional answer As String = "No")
+        WaitFor(AddressOf Agent.Idle, "no dialog before closing")
         Agent.Post(Sub(form) form.Close())
         Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
-        Do Until Ended OrElse DateTime.Now > deadline
+        Do Until Ended
+            If DateTime.Now > deadline Then Throw New TimeoutException("the program did not end on closing")
             If Agent.DialogText() <> "" Then Agent.Answer(If(Agent.HasButton(answer), answer, "OK"))
             Thread.Sleep(200)
         Loop
@@ -104,9 +95,7 @@ Public NotInheritable Class ProgramRun
     End Sub
 End Class
 
-''' <summary>
-''' Lives in the program's application domain: finds its forms and runs steps on its UI thread.
-''' </summary>
+''' <summary>Lives in the program's application domain: finds its forms and runs steps on its UI thread.</summary>
 Public Class Agent
     Inherits MarshalByRefObject
 
@@ -156,6 +145,14 @@ Public Class Agent
         Return OpenForms().Where(Function(f) f.Visible AndAlso f.Modal).ToArray()
     End Function
 
+    ''' <summary>
+    ''' True when the UI thread runs only Mono's main message loop: no dialog's loop is running or still ending, so that a
+    ''' close ends the main loop and not a dialog's.
+    ''' </summary>
+    Public Function Idle() As Boolean
+        Return CBool(Run(Function(f) New StackTrace().GetFrames().Count(Function(s) s.GetMethod().Name = "RunLoop") = 1))
+    End Function
+
     Public Function IsReady() As Boolean
         Dim form As Form = Main()
         Return form IsNot Nothing AndAlso form.Visible
@@ -200,6 +197,22 @@ Public Class Agent
         Dim form As Form = Main()
         form.BeginInvoke(New Action(AddressOf Field(Of DevExpress.XtraBars.BarItem)(form, itemName).PerformClick))
     End Sub
+
+    ''' <summary>The main window's ribbon page at that index.</summary>
+    Public Shared Function Page(form As Form, index As Integer) As ScanPage
+        Return DirectCast(Field(Of DevExpress.XtraBars.Ribbon.RibbonControl)(form, "ribbonControl1").Pages(index), ScanPage)
+    End Function
+
+    ''' <summary>The entry's host that the main panel shows, if any.</summary>
+    Public Shared Function Shown(form As Form) As ElementHost
+        Return Field(Of Panel)(form, "panel1").Controls.OfType(Of ElementHost)().FirstOrDefault()
+    End Function
+
+    ''' <summary>Opens the page's entry with its button, as the user does, and gives back its element of that type.</summary>
+    Public Shared Function Open(Of T)(form As Form, page As Integer, entry As Integer) As T
+        Agent.Page(form, page).MenuButtons(entry).PerformClick()
+        Return Shown(form).GetElements().OfType(Of T)().First()
+    End Function
 
     ''' <summary>Every element of the main window's pages.</summary>
     Public Shared Function Elements(form As Form) As IEnumerable(Of RunnableBase)

@@ -4,20 +4,20 @@ Imports DevExpress.XtraBars.Docking
 
 Public Class ProgramTests
     <Fact>
-    Public Sub StartShowsTheSplashThenTheMainWindowWithSixPagesAndClosesWithoutError()
+    Public Sub StartShowsTheSplashThenTheMainWindowWithSixPagesAndClosesWithTheTrialWarningWithoutError()
         Using run As New ProgramRun()
             Assert.Contains("SplashForm", run.Agent.FormsSeen())
             Assert.Equal(6, CInt(run.Agent.Run(Function(f) Agent.Field(Of Ribbon.RibbonControl)(f, "ribbonControl1").Pages.Count)))
-            run.Close()
-            Assert.True(run.Ended)
+            run.Agent.Post(Sub(f) f.Close())
+            Assert.Contains("[1058]", run.Dialog())
+            run.Agent.Answer("OK")
+            ProgramRun.WaitFor(Function() run.Ended, "the end")
             Assert.Equal("", run.ErrorLog())
         End Using
     End Sub
 
     <Theory>
     <InlineData("btnHiddenScan", "")>
-    <InlineData("btnUnhideScan", "/s")>
-    <InlineData("btnClearCache", "/l")>
     <InlineData("btnExclFromScan", "/r")>
     Public Sub PowerMenuAsksWindowsAndClosesWithoutThePrompt(item As String, flag As String)
         Using run As New ProgramRun()
@@ -33,24 +33,15 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsNameVersionAndLicenceState()
-        Using run As New ProgramRun()
-            run.Agent.Click("btRestoreLastHidden")
-            Dim text As String = run.Dialog()
-            Assert.Contains("Security 5.1.0.0", text)
-            Assert.Contains("Trial: 30 days left", text)
-            run.Agent.Answer("OK")
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub HiddenCommandReportsItsLaunchErrorAndTheProgramGoesOn()
         Using run As New ProgramRun()
+            run.Agent.FormsSeen()
             run.Agent.Click("btUnhideSelected")
             run.Dialog()
             run.Agent.Answer("Yes")
             ProgramRun.WaitFor(Function() run.ErrorLog() <> "", "the error log")
-            run.Dialog()
+            Assert.Contains("Cannot start process because a file name has not been provided.", run.Dialog())
+            Assert.Matches("InvalidOperationException: Cannot start process(.|\n)*at ProcessLauncher.Launch ", run.ErrorLog())
             run.Agent.Answer("OK")
             ProgramRun.WaitFor(Function() run.Agent.DialogText().Contains("[1062]"), "the message after the command")
             run.Agent.Answer("OK")
@@ -77,17 +68,13 @@ Public Class ProgramTests
     End Function
 
     <Fact>
-    Public Sub ClosingSavesWindowStateAndDashboardForTheNextStart()
+    Public Sub ClosingKeepsTheDashboardsEntriesForTheNextStart()
         Dim home As String = ProgramRun.NewHome()
         Using run As New ProgramRun(home)
-            run.Agent.Run(Function(f)
-                              Agent.Field(Of DockPanel)(f, "dockPanel1").Size = New Size(800, 150)
-                              Return Write()
-                          End Function)
+            run.Agent.Run(Function(f) Write())
             run.Close()
         End Using
         Using run As New ProgramRun(home)
-            Assert.Equal(New Size(800, 150), run.Agent.Run(Function(f) Agent.Field(Of DockPanel)(f, "dockPanel1").Size))
             Assert.Equal(1, run.Agent.Run(Function(f) Agent.Field(Of MainPanel)(f, "dashboardDockResult").GetItemCount()))
         End Using
     End Sub

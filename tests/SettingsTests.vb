@@ -85,8 +85,9 @@ Public Class SettingsTests
     Public Sub SupportLinkThatCannotOpenIsReported()
         Using run As New ProgramRun()
             run.Agent.Post(AddressOf ClickLink)
+            Assert.Contains("Cannot start process because a file name has not been provided.", run.Dialog())
+            Assert.Matches("InvalidOperationException: Cannot start process(.|\n)*at SupportLink.Open ", run.ErrorLog())
             AnswerDialog(run, "OK")
-            Assert.False(run.Ended)
             Assert.True(run.Agent.IsReady())
         End Using
     End Sub
