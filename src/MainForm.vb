@@ -23,7 +23,7 @@ Partial Friend NotInheritable Class MainForm
     Private diskViews As DiskPage()
     Private summaryView As SummaryPage
     Private temperatureViews As TemperaturePage()
-    Private attributeView As AttributePage
+    Private ReadOnly attributeViews As New List(Of AttributePage)()
     Private healthView As HealthPage
     Private pagesReady As Boolean
 
@@ -225,10 +225,11 @@ Partial Friend NotInheritable Class MainForm
                                         Try
                                             If snapshot.Attributes().Length > 0 Then
                                                 For index As Integer = 0 To snapshot.Attributes().Length - 1
-                                                    Me.attributeView = New AttributePage(snapshot, index)
+                                                    Dim view As New AttributePage(snapshot, index)
+                                                    Me.attributeViews.Add(view)
                                                     Dim item As RunnerItem
                                                     Dim targetPage As ScanPage
-                                                    item = New RunnerItem(New ElementHost(New RunnableBase() {Me.attributeView}), StringDecoder.Decode("", 5), String.Format(SG.Tr(StringDecoder.Decode("", 5), 1041), If(snapshot.Disks().Length > 1, StringDecoder.Decode("", 0) & (index + 1).ToString(), "")), SG.Tr(StringDecoder.Decode("", 3), 1042), False)
+                                                    item = New RunnerItem(New ElementHost(New RunnableBase() {view}), StringDecoder.Decode("", 5), String.Format(SG.Tr(StringDecoder.Decode("", 5), 1041), If(snapshot.Disks().Length > 1, StringDecoder.Decode("", 0) & (index + 1).ToString(), "")), SG.Tr(StringDecoder.Decode("", 3), 1042), False)
                                                     targetPage = DirectCast(Me.ribbonControl1.Pages(0), ScanPage)
                                                     targetPage.AddEntry(item)
                                                     Me.ribbonControl1.Items.Add(targetPage.MenuButtons(targetPage.MenuButtons.Count - 1))
@@ -268,14 +269,19 @@ Partial Friend NotInheritable Class MainForm
                 Dim diskIndex As Integer = index
                 reader.Refresh(index)
                 If reader.IsSmartCorrect Then
-                    Dim item As RunnerItem
-                    Dim targetPage As ScanPage
-                    Dim elements As RunnableBase() = New RunnableBase() {New SmartRunnable(reader, diskIndex)}
-                    item = New RunnerItem(New ElementHost(elements), StringDecoder.Decode("", 7), String.Format(SG.Tr(StringDecoder.Decode("", 7), 1045), number), SG.Tr(StringDecoder.Decode("", 1), 1046), True)
-                    number += 1
-                    targetPage = DirectCast(Me.ribbonControl1.Pages(0), ScanPage)
-                    targetPage.AddEntry(item)
-                    Me.ribbonControl1.Items.Add(targetPage.MenuButtons(targetPage.MenuButtons.Count - 1))
+                    If Me.Disposing OrElse Me.IsDisposed Then
+                        Exit Sub
+                    End If
+                    Me.Invoke(New MethodInvoker(Sub()
+                                                    Dim item As RunnerItem
+                                                    Dim targetPage As ScanPage
+                                                    Dim elements As RunnableBase() = New RunnableBase() {New SmartRunnable(reader, diskIndex)}
+                                                    item = New RunnerItem(New ElementHost(elements), StringDecoder.Decode("", 7), String.Format(SG.Tr(StringDecoder.Decode("", 7), 1045), number), SG.Tr(StringDecoder.Decode("", 1), 1046), True)
+                                                    number += 1
+                                                    targetPage = DirectCast(Me.ribbonControl1.Pages(0), ScanPage)
+                                                    targetPage.AddEntry(item)
+                                                    Me.ribbonControl1.Items.Add(targetPage.MenuButtons(targetPage.MenuButtons.Count - 1))
+                                                End Sub))
                 End If
             Next
         Catch ex As Exception
@@ -293,7 +299,9 @@ Partial Friend NotInheritable Class MainForm
                 view.UpdateInfo(snapshot)
             Next
             Me.summaryView.UpdateInfo(snapshot)
-            Me.attributeView.UpdateInfo(snapshot.Attributes())
+            For Each view As AttributePage In Me.attributeViews
+                view.UpdateInfo(snapshot.Attributes())
+            Next
             Me.healthView.UpdateInfo(snapshot)
         Catch ex As Exception
             Me.timer1.Enabled = False
@@ -536,6 +544,8 @@ Partial Friend NotInheritable Class MainForm
                 dialog.ShowDialog()
             End If
         End If
+        ' The exit and power buttons skip the prompts for this close only.
+        ConfirmOnClose = True
         Me.isOpen = False
         Me.SaveWindowState()
         SHChangeNotify(&H8000000UI, 0UI, IntPtr.Zero, IntPtr.Zero)

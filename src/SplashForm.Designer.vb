@@ -8,6 +8,7 @@ Partial Class SplashForm
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
+        If disposing Then _background.Dispose()
 
         MyBase.Dispose(disposing)
     End Sub

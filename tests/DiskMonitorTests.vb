@@ -105,11 +105,21 @@ Public Class DiskMonitorTests
     <Fact>
     Public Sub PagesFollowAChangeOfTheFilesAtTheNextRefresh()
         MakeDisk("c")
+        MakeDisk("e")
         Using run As New ProgramRun()
-            WaitForPages(run, 1)
+            WaitForPages(run, 2)
             MakeDisk("c", 9)
             ProgramRun.WaitFor(Function() CStr(run.Agent.Run(Function(f) Agent.Texts(Agent.Field(Of HealthPage)(f, "healthView").GetElements()(0)))).Contains("c: Failing: 5 (9 <= 10)"), "the health page")
-            Assert.Contains("5|9|9|10|3", CStr(run.Agent.Run(Function(f) String.Join(",", Agent.Field(Of AttributePage)(f, "attributeView").Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))))))
+            Assert.Contains("5|9|9|10|3", CStr(run.Agent.Run(Function(f) String.Join(",", Agent.Page(f, 0).Entries.First(Function(e) e.Title = "[1041]").Host.GetElements()(0).Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)))))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutSmartDisksThePagesGoOnRefreshing()
+        Using run As New ProgramRun()
+            WaitForPages(run, 0)
+            Threading.Thread.Sleep(1500)
+            Assert.Equal("", run.ErrorLog())
         End Using
     End Sub
 

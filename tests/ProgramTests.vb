@@ -29,6 +29,12 @@ Public Class ProgramTests
             run.Agent.Click(item)
             ProgramRun.WaitFor(Function() run.Ended, "the end")
             Assert.Equal(flag, If(File.Exists(bin & "/asked"), File.ReadAllText(bin & "/asked").Trim(), ""))
+            Using again As New ProgramRun(run.Home)
+                again.Agent.Post(Sub(f) f.Close())
+                Assert.Contains("[1058]", again.Dialog())
+                again.Agent.Answer("OK")
+                ProgramRun.WaitFor(Function() again.Ended, "the end")
+            End Using
         End Using
     End Sub
 
