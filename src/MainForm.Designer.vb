@@ -17,11 +17,11 @@ Partial Class MainForm
         Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(MainForm))
         Me.ribbonControl1 = New DevExpress.XtraBars.Ribbon.RibbonControl()
         Me.ApplicationMenu = New DevExpress.XtraBars.Ribbon.ApplicationMenu(Me.components)
-        Me.btnScanners = New DevExpress.XtraBars.BarSubItem()
-        Me.btnHiddenScan = New DevExpress.XtraBars.BarButtonItem()
-        Me.btnUnhideScan = New DevExpress.XtraBars.BarButtonItem()
-        Me.btnClearCache = New DevExpress.XtraBars.BarButtonItem()
-        Me.btnExclFromScan = New DevExpress.XtraBars.BarButtonItem()
+        Me.btnPowerMenu = New DevExpress.XtraBars.BarSubItem()
+        Me.btnExit = New DevExpress.XtraBars.BarButtonItem()
+        Me.btnShutdown = New DevExpress.XtraBars.BarButtonItem()
+        Me.btnLogOff = New DevExpress.XtraBars.BarButtonItem()
+        Me.btnRestart = New DevExpress.XtraBars.BarButtonItem()
         Me.btHideSelected = New DevExpress.XtraBars.BarButtonItem()
         Me.btUnhideSelected = New DevExpress.XtraBars.BarButtonItem()
         Me.btRestoreLastHidden = New DevExpress.XtraBars.BarButtonItem()
@@ -73,7 +73,7 @@ Partial Class MainForm
         Me.ribbonControl1.ExpandCollapseItem.Id = 0
         Me.ribbonControl1.ExpandCollapseItem.Name = ""
         Me.ribbonControl1.Images = Me.imageCollection
-        Me.ribbonControl1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.ribbonControl1.ExpandCollapseItem, Me.btHideSelected, Me.btUnhideSelected, Me.btRestoreLastHidden, Me.btnScanners, Me.bsiHardDisksInfo, Me.btnHiddenScan, Me.btnUnhideScan, Me.btnClearCache, Me.btnExclFromScan, Me.diskSmartButton, Me.btScript, Me.btnScan})
+        Me.ribbonControl1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.ribbonControl1.ExpandCollapseItem, Me.btHideSelected, Me.btUnhideSelected, Me.btRestoreLastHidden, Me.btnPowerMenu, Me.bsiHardDisksInfo, Me.btnExit, Me.btnShutdown, Me.btnLogOff, Me.btnRestart, Me.diskSmartButton, Me.btScript, Me.btnScan})
         Me.ribbonControl1.LargeImages = Me.imageList1
         Me.ribbonControl1.Location = New System.Drawing.Point(0, 0)
         Me.ribbonControl1.MaxItemId = 39
@@ -82,16 +82,16 @@ Partial Class MainForm
         Me.ribbonControl1.ShowPageHeadersMode = DevExpress.XtraBars.Ribbon.ShowPageHeadersMode.Hide
         Me.ribbonControl1.Size = New System.Drawing.Size(930, 52)
         Me.ribbonControl1.StatusBar = Me.ribbonStatusBar1
-        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btnScanners)
+        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btnPowerMenu)
         Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btHideSelected)
         Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btRestoreLastHidden)
         Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btScript)
         '
         'ApplicationMenu
         '
-        Me.ApplicationMenu.ItemLinks.Add(Me.btnScanners)
+        Me.ApplicationMenu.ItemLinks.Add(Me.btnPowerMenu)
         Me.ApplicationMenu.ItemLinks.Add(Me.btHideSelected)
-        Me.ApplicationMenu.ItemLinks.Add(Me.btnHiddenScan)
+        Me.ApplicationMenu.ItemLinks.Add(Me.btnExit)
         Me.ApplicationMenu.ItemLinks.Add(Me.btUnhideSelected)
         Me.ApplicationMenu.ItemLinks.Add(Me.btRestoreLastHidden)
         Me.ApplicationMenu.ItemLinks.Add(Me.btScript)
@@ -99,45 +99,45 @@ Partial Class MainForm
         Me.ApplicationMenu.Ribbon = Me.ribbonControl1
         Me.ApplicationMenu.ShowRightPane = True
         '
-        'btnScanners
+        'btnPowerMenu
         '
-        Me.btnScanners.Caption = "Приложения"
-        Me.btnScanners.Id = 19
-        Me.btnScanners.ImageIndex = 0
-        Me.btnScanners.LargeImageIndex = 4
-        Me.btnScanners.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.btnHiddenScan), New DevExpress.XtraBars.LinkPersistInfo(Me.btnUnhideScan), New DevExpress.XtraBars.LinkPersistInfo(Me.btnClearCache), New DevExpress.XtraBars.LinkPersistInfo(Me.btnExclFromScan)})
-        Me.btnScanners.MenuDrawMode = DevExpress.XtraBars.MenuDrawMode.LargeImagesText
-        Me.btnScanners.Name = "btnScanners"
-        Me.btnScanners.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large
+        Me.btnPowerMenu.Caption = "Приложения"
+        Me.btnPowerMenu.Id = 19
+        Me.btnPowerMenu.ImageIndex = 0
+        Me.btnPowerMenu.LargeImageIndex = 4
+        Me.btnPowerMenu.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.btnExit), New DevExpress.XtraBars.LinkPersistInfo(Me.btnShutdown), New DevExpress.XtraBars.LinkPersistInfo(Me.btnLogOff), New DevExpress.XtraBars.LinkPersistInfo(Me.btnRestart)})
+        Me.btnPowerMenu.MenuDrawMode = DevExpress.XtraBars.MenuDrawMode.LargeImagesText
+        Me.btnPowerMenu.Name = "btnPowerMenu"
+        Me.btnPowerMenu.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large
         '
-        'btnHiddenScan
+        'btnExit
         '
-        Me.btnHiddenScan.Caption = "Скрыть"
-        Me.btnHiddenScan.Id = 21
-        Me.btnHiddenScan.Name = "btnHiddenScan"
-        AddHandler Me.btnHiddenScan.ItemClick, AddressOf Me.btnHiddenScan_ItemClick
+        Me.btnExit.Caption = "Скрыть"
+        Me.btnExit.Id = 21
+        Me.btnExit.Name = "btnExit"
+        AddHandler Me.btnExit.ItemClick, AddressOf Me.btnExit_ItemClick
         '
-        'btnUnhideScan
+        'btnShutdown
         '
-        Me.btnUnhideScan.Caption = "Неактивные"
-        Me.btnUnhideScan.Id = 22
-        Me.btnUnhideScan.Name = "btnUnhideScan"
-        AddHandler Me.btnUnhideScan.ItemClick, AddressOf Me.btnUnhideScan_ItemClick
+        Me.btnShutdown.Caption = "Неактивные"
+        Me.btnShutdown.Id = 22
+        Me.btnShutdown.Name = "btnShutdown"
+        AddHandler Me.btnShutdown.ItemClick, AddressOf Me.btnShutdown_ItemClick
         '
-        'btnClearCache
+        'btnLogOff
         '
-        Me.btnClearCache.Caption = "Очистить кэш"
-        Me.btnClearCache.Id = 23
-        Me.btnClearCache.Name = "btnClearCache"
-        AddHandler Me.btnClearCache.ItemClick, AddressOf Me.btnClearCache_ItemClick
+        Me.btnLogOff.Caption = "Очистить кэш"
+        Me.btnLogOff.Id = 23
+        Me.btnLogOff.Name = "btnLogOff"
+        AddHandler Me.btnLogOff.ItemClick, AddressOf Me.btnLogOff_ItemClick
         '
-        'btnExclFromScan
+        'btnRestart
         '
-        Me.btnExclFromScan.Caption = "Исключить из сканирования"
-        Me.btnExclFromScan.Id = 24
-        Me.btnExclFromScan.LargeGlyph = CType(resources.GetObject("btnExclFromScan.LargeGlyph"), System.Drawing.Image)
-        Me.btnExclFromScan.Name = "btnExclFromScan"
-        AddHandler Me.btnExclFromScan.ItemClick, AddressOf Me.btnExclFromScan_ItemClick
+        Me.btnRestart.Caption = "Исключить из сканирования"
+        Me.btnRestart.Id = 24
+        Me.btnRestart.LargeGlyph = CType(resources.GetObject("btnRestart.LargeGlyph"), System.Drawing.Image)
+        Me.btnRestart.Name = "btnRestart"
+        AddHandler Me.btnRestart.ItemClick, AddressOf Me.btnRestart_ItemClick
         '
         'btHideSelected
         '
@@ -244,7 +244,7 @@ Partial Class MainForm
         '
         'popupMenu1
         '
-        Me.popupMenu1.ItemLinks.Add(Me.btnScanners)
+        Me.popupMenu1.ItemLinks.Add(Me.btnPowerMenu)
         Me.popupMenu1.ItemLinks.Add(Me.btHideSelected)
         Me.popupMenu1.ItemLinks.Add(Me.btUnhideSelected)
         Me.popupMenu1.ItemLinks.Add(Me.btRestoreLastHidden)
@@ -424,12 +424,12 @@ Partial Class MainForm
     Private btHideSelected As DevExpress.XtraBars.BarButtonItem
     Private btUnhideSelected As DevExpress.XtraBars.BarButtonItem
     Private btRestoreLastHidden As DevExpress.XtraBars.BarButtonItem
-    Private btnScanners As DevExpress.XtraBars.BarSubItem
+    Private btnPowerMenu As DevExpress.XtraBars.BarSubItem
     Private bsiHardDisksInfo As DevExpress.XtraBars.BarLinkContainerItem
-    Private btnHiddenScan As DevExpress.XtraBars.BarButtonItem
-    Private btnUnhideScan As DevExpress.XtraBars.BarButtonItem
-    Private btnClearCache As DevExpress.XtraBars.BarButtonItem
-    Private btnExclFromScan As DevExpress.XtraBars.BarButtonItem
+    Private btnExit As DevExpress.XtraBars.BarButtonItem
+    Private btnShutdown As DevExpress.XtraBars.BarButtonItem
+    Private btnLogOff As DevExpress.XtraBars.BarButtonItem
+    Private btnRestart As DevExpress.XtraBars.BarButtonItem
     Private ApplicationMenu As DevExpress.XtraBars.Ribbon.ApplicationMenu
     Private imageList1 As System.Windows.Forms.ImageList
     Private diskSmartButton As DevExpress.XtraBars.BarButtonItem

@@ -70,11 +70,11 @@ Partial Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub LocalizeCaptions()
-        Me.btnScanners.Caption = SG.Tr(StringDecoder.Decode("", 0), 1068)
-        Me.btnHiddenScan.Caption = SG.Tr(StringDecoder.Decode("", 1), 1069)
-        Me.btnUnhideScan.Caption = SG.Tr(StringDecoder.Decode("", 2), 1070)
-        Me.btnClearCache.Caption = SG.Tr(StringDecoder.Decode("", 2), 1071)
-        Me.btnExclFromScan.Caption = SG.Tr(StringDecoder.Decode("", 2), 1072)
+        Me.btnPowerMenu.Caption = SG.Tr(StringDecoder.Decode("", 0), 1068)
+        Me.btnExit.Caption = SG.Tr(StringDecoder.Decode("", 1), 1069)
+        Me.btnShutdown.Caption = SG.Tr(StringDecoder.Decode("", 2), 1070)
+        Me.btnLogOff.Caption = SG.Tr(StringDecoder.Decode("", 2), 1071)
+        Me.btnRestart.Caption = SG.Tr(StringDecoder.Decode("", 2), 1072)
         Me.btHideSelected.Caption = SG.Tr(StringDecoder.Decode("", 3), 1073)
         Me.btUnhideSelected.Caption = SG.Tr(StringDecoder.Decode("", 8), 1074)
         Me.btRestoreLastHidden.Caption = SG.Tr(StringDecoder.Decode("", 1), 1075)
@@ -598,24 +598,24 @@ Partial Friend NotInheritable Class MainForm
         End If
     End Sub
 
-    Private Sub btnHiddenScan_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btnExit_ItemClick(sender As Object, e As ItemClickEventArgs)
         ConfirmOnClose = False
         Me.Close()
     End Sub
 
-    Private Sub btnUnhideScan_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btnShutdown_ItemClick(sender As Object, e As ItemClickEventArgs)
         ConfirmOnClose = False
         PowerHelper.Execute(PowerHelper.PowerAction.Shutdown)
         Me.Close()
     End Sub
 
-    Private Sub btnClearCache_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btnLogOff_ItemClick(sender As Object, e As ItemClickEventArgs)
         ConfirmOnClose = False
         PowerHelper.Execute(PowerHelper.PowerAction.LogOff)
         Me.Close()
     End Sub
 
-    Private Sub btnExclFromScan_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btnRestart_ItemClick(sender As Object, e As ItemClickEventArgs)
         ConfirmOnClose = False
         PowerHelper.Execute(PowerHelper.PowerAction.Restart)
         Me.Close()

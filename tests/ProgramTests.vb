@@ -17,15 +17,15 @@ Public Class ProgramTests
     End Sub
 
     <Theory>
-    <InlineData("btnHiddenScan", "")>
-    <InlineData("btnExclFromScan", "/r")>
+    <InlineData("btnExit", "")>
+    <InlineData("btnRestart", "/r")>
     Public Sub PowerMenuAsksWindowsAndClosesWithoutThePrompt(item As String, flag As String)
         Using run As New ProgramRun()
             Dim bin As String = Directory.CreateDirectory(Path.Combine(run.Home, "bin")).FullName
             File.WriteAllText(Path.Combine(bin, "shutdown.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > """ & bin & "/asked""" & vbLf)
             Process.Start("chmod", "+x " & bin & "/shutdown.exe").WaitForExit()
             Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
-            Assert.Contains(item, CStr(run.Agent.Run(Function(f) String.Join(" ", Agent.Field(Of BarSubItem)(f, "btnScanners").LinksPersistInfo.Select(Function(l) l.Item.Name)))))
+            Assert.Contains(item, CStr(run.Agent.Run(Function(f) String.Join(" ", Agent.Field(Of BarSubItem)(f, "btnPowerMenu").LinksPersistInfo.Select(Function(l) l.Item.Name)))))
             run.Agent.Click(item)
             ProgramRun.WaitFor(Function() run.Ended, "the end")
             Assert.Equal(flag, If(File.Exists(bin & "/asked"), File.ReadAllText(bin & "/asked").Trim(), ""))
