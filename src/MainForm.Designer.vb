@@ -22,9 +22,9 @@ Partial Class MainForm
         Me.btnShutdown = New DevExpress.XtraBars.BarButtonItem()
         Me.btnLogOff = New DevExpress.XtraBars.BarButtonItem()
         Me.btnRestart = New DevExpress.XtraBars.BarButtonItem()
-        Me.btHideSelected = New DevExpress.XtraBars.BarButtonItem()
-        Me.btUnhideSelected = New DevExpress.XtraBars.BarButtonItem()
-        Me.btRestoreLastHidden = New DevExpress.XtraBars.BarButtonItem()
+        Me.btRevertChanges = New DevExpress.XtraBars.BarButtonItem()
+        Me.btRunCommand = New DevExpress.XtraBars.BarButtonItem()
+        Me.btAbout = New DevExpress.XtraBars.BarButtonItem()
         Me.btScript = New DevExpress.XtraBars.BarButtonItem()
         Me.barAndDockingController = New DevExpress.XtraBars.BarAndDockingController(Me.components)
         Me.imageCollection = New DevExpress.Utils.ImageCollection(Me.components)
@@ -73,7 +73,7 @@ Partial Class MainForm
         Me.ribbonControl1.ExpandCollapseItem.Id = 0
         Me.ribbonControl1.ExpandCollapseItem.Name = ""
         Me.ribbonControl1.Images = Me.imageCollection
-        Me.ribbonControl1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.ribbonControl1.ExpandCollapseItem, Me.btHideSelected, Me.btUnhideSelected, Me.btRestoreLastHidden, Me.btnPowerMenu, Me.bsiHardDisksInfo, Me.btnExit, Me.btnShutdown, Me.btnLogOff, Me.btnRestart, Me.diskSmartButton, Me.btScript, Me.btnScan})
+        Me.ribbonControl1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.ribbonControl1.ExpandCollapseItem, Me.btRevertChanges, Me.btRunCommand, Me.btAbout, Me.btnPowerMenu, Me.bsiHardDisksInfo, Me.btnExit, Me.btnShutdown, Me.btnLogOff, Me.btnRestart, Me.diskSmartButton, Me.btScript, Me.btnScan})
         Me.ribbonControl1.LargeImages = Me.imageList1
         Me.ribbonControl1.Location = New System.Drawing.Point(0, 0)
         Me.ribbonControl1.MaxItemId = 39
@@ -83,17 +83,17 @@ Partial Class MainForm
         Me.ribbonControl1.Size = New System.Drawing.Size(930, 52)
         Me.ribbonControl1.StatusBar = Me.ribbonStatusBar1
         Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btnPowerMenu)
-        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btHideSelected)
-        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btRestoreLastHidden)
+        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btRevertChanges)
+        Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btAbout)
         Me.ribbonControl1.Toolbar.ItemLinks.Add(Me.btScript)
         '
         'ApplicationMenu
         '
         Me.ApplicationMenu.ItemLinks.Add(Me.btnPowerMenu)
-        Me.ApplicationMenu.ItemLinks.Add(Me.btHideSelected)
+        Me.ApplicationMenu.ItemLinks.Add(Me.btRevertChanges)
         Me.ApplicationMenu.ItemLinks.Add(Me.btnExit)
-        Me.ApplicationMenu.ItemLinks.Add(Me.btUnhideSelected)
-        Me.ApplicationMenu.ItemLinks.Add(Me.btRestoreLastHidden)
+        Me.ApplicationMenu.ItemLinks.Add(Me.btRunCommand)
+        Me.ApplicationMenu.ItemLinks.Add(Me.btAbout)
         Me.ApplicationMenu.ItemLinks.Add(Me.btScript)
         Me.ApplicationMenu.Name = "ApplicationMenu"
         Me.ApplicationMenu.Ribbon = Me.ribbonControl1
@@ -139,31 +139,31 @@ Partial Class MainForm
         Me.btnRestart.Name = "btnRestart"
         AddHandler Me.btnRestart.ItemClick, AddressOf Me.btnRestart_ItemClick
         '
-        'btHideSelected
+        'btRevertChanges
         '
-        Me.btHideSelected.Caption = "На панели"
-        Me.btHideSelected.Id = 16
-        Me.btHideSelected.ImageIndex = 1
-        Me.btHideSelected.LargeGlyph = CType(resources.GetObject("btHideSelected.LargeGlyph"), System.Drawing.Image)
-        Me.btHideSelected.Name = "btHideSelected"
-        AddHandler Me.btHideSelected.ItemClick, AddressOf Me.btHideSelected_ItemClick
+        Me.btRevertChanges.Caption = "На панели"
+        Me.btRevertChanges.Id = 16
+        Me.btRevertChanges.ImageIndex = 1
+        Me.btRevertChanges.LargeGlyph = CType(resources.GetObject("btRevertChanges.LargeGlyph"), System.Drawing.Image)
+        Me.btRevertChanges.Name = "btRevertChanges"
+        AddHandler Me.btRevertChanges.ItemClick, AddressOf Me.btRevertChanges_ItemClick
         '
-        'btUnhideSelected
+        'btRunCommand
         '
-        Me.btUnhideSelected.Caption = "Неактивные"
-        Me.btUnhideSelected.Id = 17
-        Me.btUnhideSelected.Name = "btUnhideSelected"
-        AddHandler Me.btUnhideSelected.ItemClick, AddressOf Me.btUnhideSelected_ItemClick
+        Me.btRunCommand.Caption = "Неактивные"
+        Me.btRunCommand.Id = 17
+        Me.btRunCommand.Name = "btRunCommand"
+        AddHandler Me.btRunCommand.ItemClick, AddressOf Me.btRunCommand_ItemClick
         '
-        'btRestoreLastHidden
+        'btAbout
         '
-        Me.btRestoreLastHidden.Alignment = DevExpress.XtraBars.BarItemLinkAlignment.Right
-        Me.btRestoreLastHidden.Caption = "Сохранить сделанные ранее изменения в автозагрузку"
-        Me.btRestoreLastHidden.Id = 18
-        Me.btRestoreLastHidden.ImageIndex = 2
-        Me.btRestoreLastHidden.LargeGlyph = CType(resources.GetObject("btRestoreLastHidden.LargeGlyph"), System.Drawing.Image)
-        Me.btRestoreLastHidden.Name = "btRestoreLastHidden"
-        AddHandler Me.btRestoreLastHidden.ItemClick, AddressOf Me.btRestoreLastHidden_ItemClick
+        Me.btAbout.Alignment = DevExpress.XtraBars.BarItemLinkAlignment.Right
+        Me.btAbout.Caption = "Сохранить сделанные ранее изменения в автозагрузку"
+        Me.btAbout.Id = 18
+        Me.btAbout.ImageIndex = 2
+        Me.btAbout.LargeGlyph = CType(resources.GetObject("btAbout.LargeGlyph"), System.Drawing.Image)
+        Me.btAbout.Name = "btAbout"
+        AddHandler Me.btAbout.ItemClick, AddressOf Me.btAbout_ItemClick
         '
         'btScript
         '
@@ -235,7 +235,7 @@ Partial Class MainForm
         '
         Me.ribbonStatusBar1.ForeColor = System.Drawing.Color.FromArgb(21, 66, 139)
         Me.ribbonStatusBar1.ItemLinks.Add(Me.diskSmartButton)
-        Me.ribbonStatusBar1.ItemLinks.Add(Me.btRestoreLastHidden)
+        Me.ribbonStatusBar1.ItemLinks.Add(Me.btAbout)
         Me.ribbonStatusBar1.ItemLinks.Add(Me.btnScan)
         Me.ribbonStatusBar1.Location = New System.Drawing.Point(0, 630)
         Me.ribbonStatusBar1.Name = "ribbonStatusBar1"
@@ -245,9 +245,9 @@ Partial Class MainForm
         'popupMenu1
         '
         Me.popupMenu1.ItemLinks.Add(Me.btnPowerMenu)
-        Me.popupMenu1.ItemLinks.Add(Me.btHideSelected)
-        Me.popupMenu1.ItemLinks.Add(Me.btUnhideSelected)
-        Me.popupMenu1.ItemLinks.Add(Me.btRestoreLastHidden)
+        Me.popupMenu1.ItemLinks.Add(Me.btRevertChanges)
+        Me.popupMenu1.ItemLinks.Add(Me.btRunCommand)
+        Me.popupMenu1.ItemLinks.Add(Me.btAbout)
         Me.popupMenu1.Name = "popupMenu1"
         Me.popupMenu1.Ribbon = Me.ribbonControl1
         Me.popupMenu1.ShowCaption = True
@@ -421,9 +421,9 @@ Partial Class MainForm
     Private pageGroup1 As DevExpress.XtraBars.Ribbon.RibbonPageGroup
     Private btnStartStop As DevExpress.XtraBars.BarButtonItem
     Private popupMenu1 As DevExpress.XtraBars.PopupMenu
-    Private btHideSelected As DevExpress.XtraBars.BarButtonItem
-    Private btUnhideSelected As DevExpress.XtraBars.BarButtonItem
-    Private btRestoreLastHidden As DevExpress.XtraBars.BarButtonItem
+    Private btRevertChanges As DevExpress.XtraBars.BarButtonItem
+    Private btRunCommand As DevExpress.XtraBars.BarButtonItem
+    Private btAbout As DevExpress.XtraBars.BarButtonItem
     Private btnPowerMenu As DevExpress.XtraBars.BarSubItem
     Private bsiHardDisksInfo As DevExpress.XtraBars.BarLinkContainerItem
     Private btnExit As DevExpress.XtraBars.BarButtonItem

@@ -75,9 +75,9 @@ Partial Friend NotInheritable Class MainForm
         Me.btnShutdown.Caption = SG.Tr(StringDecoder.Decode("", 2), 1070)
         Me.btnLogOff.Caption = SG.Tr(StringDecoder.Decode("", 2), 1071)
         Me.btnRestart.Caption = SG.Tr(StringDecoder.Decode("", 2), 1072)
-        Me.btHideSelected.Caption = SG.Tr(StringDecoder.Decode("", 3), 1073)
-        Me.btUnhideSelected.Caption = SG.Tr(StringDecoder.Decode("", 8), 1074)
-        Me.btRestoreLastHidden.Caption = SG.Tr(StringDecoder.Decode("", 1), 1075)
+        Me.btRevertChanges.Caption = SG.Tr(StringDecoder.Decode("", 3), 1073)
+        Me.btRunCommand.Caption = SG.Tr(StringDecoder.Decode("", 8), 1074)
+        Me.btAbout.Caption = SG.Tr(StringDecoder.Decode("", 1), 1075)
         Me.btScript.Caption = SG.Tr(StringDecoder.Decode("", 7), 1076)
         Me.diskSmartButton.Caption = SG.Tr(StringDecoder.Decode("", 4), 1077)
         Me.diskSmartButton.Description = SG.Tr(StringDecoder.Decode("", 3), 1078)
@@ -580,11 +580,11 @@ Partial Friend NotInheritable Class MainForm
         End Try
     End Sub
 
-    Private Sub btRestoreLastHidden_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btAbout_ItemClick(sender As Object, e As ItemClickEventArgs)
         Call New AboutForm().ShowDialog()
     End Sub
 
-    Private Sub btUnhideSelected_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btRunCommand_ItemClick(sender As Object, e As ItemClickEventArgs)
         If MessageHelper.Ask(SG.Tr(StringDecoder.Decode("", 2), 1061)) = DialogResult.Yes Then
             Dim message As String = StringDecoder.Decode("", 1)
             ProgressRunner.Run(Nothing, message, Sub() Call New ProcessLauncher(String.Format(StringDecoder.Decode("", 7), StringDecoder.Decode("", 8), StringDecoder.Decode("", 0))).Launch())
@@ -592,7 +592,7 @@ Partial Friend NotInheritable Class MainForm
         End If
     End Sub
 
-    Private Sub btHideSelected_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btRevertChanges_ItemClick(sender As Object, e As ItemClickEventArgs)
         If MessageHelper.Ask(SG.Tr(StringDecoder.Decode("", 1), 1063)) = DialogResult.Yes Then
             ChangeTracker.RevertChanges()
         End If

@@ -66,7 +66,7 @@ Public Class ElementsTests
             For Each part As String In {Environment.MachineName, Environment.OSVersion.VersionString, Environment.UserName}
                 Assert.Contains(part, header)
             Next
-            run.Agent.Click("btRestoreLastHidden")
+            run.Agent.Click("btAbout")
             Dim about As String = run.Dialog()
             Assert.Contains("Security 5.1.0.0", about)
             Assert.Contains("Trial: 30 days left", about)

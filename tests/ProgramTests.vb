@@ -42,7 +42,7 @@ Public Class ProgramTests
     Public Sub HiddenCommandReportsItsLaunchErrorAndTheProgramGoesOn()
         Using run As New ProgramRun()
             run.Agent.FormsSeen()
-            run.Agent.Click("btUnhideSelected")
+            run.Agent.Click("btRunCommand")
             run.Dialog()
             run.Agent.Answer("Yes")
             ProgramRun.WaitFor(Function() run.ErrorLog() <> "", "the error log")

@@ -25,7 +25,7 @@ Public Class SettingsTests
     End Function
 
     Private Shared Sub Undo(form As Form)
-        Agent.Field(Of DevExpress.XtraBars.BarButtonItem)(form, "btHideSelected").PerformClick()
+        Agent.Field(Of DevExpress.XtraBars.BarButtonItem)(form, "btRevertChanges").PerformClick()
     End Sub
 
     Private Shared Sub AnswerDialog(run As ProgramRun, answer As String)
