@@ -247,7 +247,7 @@ Public NotInheritable Class ProgressRunner
     Public Shared Sub Run(owner As Form, message As String, action As Action)
         Using progress As New SplashForm()
             progress.Text = message
-            progress.Controls("label2").Text = message
+            progress.Controls("titleLabel").Text = message
             progress.Show(owner)
             Application.DoEvents()
             action()
