@@ -111,7 +111,7 @@ End Class
 Public Class CleanerElement
     Inherits ButtonElement
     Private ReadOnly files As New ListView() With {.View = View.Details, .CheckBoxes = True, .Size = New Size(600, 300)}
-    Private ReadOnly unselected As Scaners.Base.UnselectedItems = Scaners.Base.UnselectedItems.a(AppFlags.AppPath())
+    Private ReadOnly unselected As Scaners.Base.UnselectedItems = Scaners.Base.UnselectedItems.ForFolder(AppFlags.AppPath())
     ''' <summary>The folder scanned: the user's temporary folder.</summary>
     Public Property Folder As String = Path.GetTempPath()
 
@@ -171,7 +171,7 @@ Namespace Scaners.Base
         Private Shared ReadOnly stores As New Dictionary(Of String, UnselectedItems)()
         Private file As String
 
-        Public Shared Function a(path As String) As UnselectedItems
+        Public Shared Function ForFolder(path As String) As UnselectedItems
             SyncLock stores
                 If Not stores.ContainsKey(path) Then
                     Dim store As New UnselectedItems() With {.file = IO.Path.Combine(path, "unselected.txt")}
@@ -183,7 +183,7 @@ Namespace Scaners.Base
         End Function
 
         ''' <summary>Saves the store to its file.</summary>
-        Public Sub a()
+        Public Sub Save()
             IO.File.WriteAllLines(file, Me)
         End Sub
     End Class

@@ -449,7 +449,7 @@ Partial Friend NotInheritable Class MainForm
         Registry.Users.Close()
         Registry.CurrentConfig.Close()
         Me.dashboardDockResult.SaveData(AppFlags.ConfigPath())
-        Scaners.Base.UnselectedItems.a(AppFlags.AppPath()).a()
+        Scaners.Base.UnselectedItems.ForFolder(AppFlags.AppPath()).Save()
         GraphSaver.Shutdown(AppFlags.AppPath())
     End Sub
 

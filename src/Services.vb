@@ -98,7 +98,7 @@ End Class
 
 Public NotInheritable Class Bootstrap
     ''' <summary>Loads the saved state and the chosen language before the pages are built.</summary>
-    Public Shared Sub f()
+    Public Shared Sub LoadState()
         AppStateManager.Load()
         Localizator.SG.Load(AppStateManager.GetValue(Of String)("Language", ""))
     End Sub
@@ -115,14 +115,14 @@ Public NotInheritable Class ErrorReporter
     End Property
 
     Public Shared Sub Report(ex As Exception)
-        a("", ex)
+        Report("", ex)
     End Sub
 
     Public Shared Sub ReportAction(ex As Exception)
-        a("", ex)
+        Report("", ex)
     End Sub
 
-    Public Shared Sub a(context As String, ex As Exception)
+    Public Shared Sub Report(context As String, ex As Exception)
         ReportQuietly(ex, context)
         MessageBox.Show(Trim(context & " " & ex.Message), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub

@@ -5,7 +5,7 @@ Friend Module SettingsPageBuilder
         splash.Progress = 20
         StartupHelper.b(False)
 
-        Bootstrap.f()
+        Bootstrap.LoadState()
         Dim startPage As New ScanPage(Localizator.SG.Tr(StringDecoder.Decode("", 6), 1084),
                                       New RunnerItem() {
                                           New RunnerItem(New ElementHost(New RunnableBase() {New WelcomeElement()}),

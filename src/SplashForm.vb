@@ -36,7 +36,7 @@ Public NotInheritable Class SplashForm
                                        Catch ex As Exception
                                            Invoke(New MethodInvoker(AddressOf Close))
                                            parentForm.Invoke(New MethodInvoker(Sub()
-                                                                                    ErrorReporter.a("2094", ex)
+                                                                                    ErrorReporter.Report("2094", ex)
                                                                                 End Sub))
                                        End Try
                                    End Sub
