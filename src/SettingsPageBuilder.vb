@@ -14,7 +14,7 @@ Friend Module SettingsPageBuilder
                                                          Localizator.SG.Tr(StringDecoder.Decode("", 6), 1086), False)
                                       })
         splash.Progress = 40
-        Dim settingsPage As New ScanPage(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 8), 1081), 1081),
+        Dim settingsPage As New ScanPage(Localizator.SG.Tr(StringDecoder.Decode("", 8), 1081),
                                          New RunnerItem() {
                                              New RunnerItem(New ElementHost(New RunnableBase() {New InstallElement()}),
                                                             StringDecoder.Decode("", 7),
@@ -22,7 +22,7 @@ Friend Module SettingsPageBuilder
                                                             Localizator.SG.Tr(StringDecoder.Decode("", 7), 1088), False),
                                              New RunnerItem(New ElementHost(New RunnableBase() {New LanguageElement()}),
                                                             StringDecoder.Decode("", 1),
-                                                            Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 4), 1099), 1099),
+                                                            Localizator.SG.Tr(StringDecoder.Decode("", 4), 1099),
                                                             Localizator.SG.Tr(StringDecoder.Decode("", 1), 1089), False),
                                              New RunnerItem(New ElementHost(New RunnableBase() {New ThemeElement()}), GetType(ThemeElement),
                                                             StringDecoder.Decode("", 0),
@@ -57,7 +57,7 @@ Friend Module SettingsPageBuilder
                                                                       ControlFactory.a(New TweakEz()),
                                                                       ControlFactory.a(New TweakEu()),
                                                                       ControlFactory.a(New LauncherE5(), 150)}),
-                                               New ControlSection(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 6), 1099), 1099),
+                                               New ControlSection(Localizator.SG.Tr(StringDecoder.Decode("", 6), 1099),
                                                                   New System.Windows.Forms.Control() {
                                                                       ControlFactory.a(New TweakE4()),
                                                                       ControlFactory.a(New TweakE1()),
@@ -107,16 +107,16 @@ Friend Module SettingsPageBuilder
                                                                       ControlFactory.a(New TweakFv()),
                                                                       ControlFactory.a(New TweakFi()),
                                                                       ControlFactory.a(New TweakFh())}),
-                                               New ControlSection(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 7), 1106), 1106),
+                                               New ControlSection(Localizator.SG.Tr(StringDecoder.Decode("", 7), 1106),
                                                                   New System.Windows.Forms.Control() {
                                                                       ControlFactory.a(New TweakFz()),
                                                                       ControlFactory.a(New TweakF0()),
                                                                       ControlFactory.a(New TweakFy())})}),
                                                           StringDecoder.Decode("", 2),
-                                                          Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 6), 1107), 1107), 1107),
+                                                          Localizator.SG.Tr(StringDecoder.Decode("", 6), 1107),
                                                           Localizator.SG.Tr(StringDecoder.Decode("", 5), 1108), True),
                                            New RunnerItem(New ElementHost(New RunnableBase() {
-                                               New ControlSection(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 3), 1109), 1109),
+                                               New ControlSection(Localizator.SG.Tr(StringDecoder.Decode("", 3), 1109),
                                                                   New System.Windows.Forms.Control() {
                                                                       ControlFactory.a(New TweakDj()),
                                                                       ControlFactory.a(New TweakDk()),
@@ -210,7 +210,7 @@ Friend Module SettingsPageBuilder
                                                           Localizator.SG.Tr(StringDecoder.Decode("", 4), 1142), "", False),
                                            New RunnerItem(New ElementHost(New RunnableBase() {New ShortcutElementI0()}),
                                                           StringDecoder.Decode("", 1),
-                                                          Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 7), 1099), 1099), "", True)
+                                                          Localizator.SG.Tr(StringDecoder.Decode("", 7), 1099), "", True)
                                        })
         splash.Progress = 97
         Dim infoPage As New ScanPage(Localizator.SG.Tr(StringDecoder.Decode("", 8), 1145),
@@ -220,7 +220,7 @@ Friend Module SettingsPageBuilder
                                                                 New System.Windows.Forms.Control() {
                                                                     New HeaderElement(),
                                                                     ControlFactory.a(New TweakEv())}),
-                                             New ControlSection(Localizator.SG.Tr(Localizator.SG.Tr(StringDecoder.Decode("", 3), 1154), 1154),
+                                             New ControlSection(Localizator.SG.Tr(StringDecoder.Decode("", 3), 1154),
                                                                 New System.Windows.Forms.Control() {
                                                                     ControlFactory.a(New TweakD0()),
                                                                     ControlFactory.a(New TweakD1()),
