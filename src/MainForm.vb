@@ -161,12 +161,11 @@ Partial Friend NotInheritable Class MainForm
                                         Try
                                             Me.diskViews = New DiskPage(snapshot.Disks().Length - 1) {}
                                             For index As Integer = 0 To snapshot.Disks().Length - 1
-                                                Dim diskIndex As Integer = index
-                                                Dim view As New DiskPage(snapshot, diskIndex)
+                                                Dim view As New DiskPage(snapshot, index)
                                                 Me.diskViews(index) = view
                                                 Dim item As RunnerItem
                                                 Dim targetPage As ScanPage
-                                                item = New RunnerItem(New ElementHost(New RunnableBase() {view}), StringDecoder.Decode("", 0), String.Format(SG.Tr(StringDecoder.Decode("", 0), 1036), If(snapshot.Disks().Length > 1, StringDecoder.Decode("", 3) & (diskIndex + 1).ToString(), "")), SG.Tr(StringDecoder.Decode("", 0), 1037), False)
+                                                item = New RunnerItem(New ElementHost(New RunnableBase() {view}), StringDecoder.Decode("", 0), String.Format(SG.Tr(StringDecoder.Decode("", 0), 1036), If(snapshot.Disks().Length > 1, StringDecoder.Decode("", 3) & (index + 1).ToString(), "")), SG.Tr(StringDecoder.Decode("", 0), 1037), False)
                                                 targetPage = DirectCast(Me.ribbonControl1.Pages(0), ScanPage)
                                                 targetPage.AddEntry(item)
                                                 Me.ribbonControl1.Items.Add(targetPage.MenuButtons(targetPage.MenuButtons.Count - 1))
@@ -457,9 +456,7 @@ Partial Friend NotInheritable Class MainForm
         Try
             If e.Item.Host.RequiresLoading() Then
                 If Not e.Item.RequiresFullVersion OrElse Not AppFlags.IsFreeEdition Then
-                    Dim owner As MainForm = Me
-                    Dim message As String = SG.Tr(StringDecoder.Decode("", 4), 1057)
-                    ProgressRunner.Run(owner, message, Sub() Me.ActivateItem(e.Item))
+                    ProgressRunner.Run(Me, SG.Tr(StringDecoder.Decode("", 4), 1057), Sub() Me.ActivateItem(e.Item))
                     Return
                 End If
             End If
@@ -586,8 +583,7 @@ Partial Friend NotInheritable Class MainForm
 
     Private Sub btRunCommand_ItemClick(sender As Object, e As ItemClickEventArgs)
         If MessageHelper.Ask(SG.Tr(StringDecoder.Decode("", 2), 1061)) = DialogResult.Yes Then
-            Dim message As String = StringDecoder.Decode("", 1)
-            ProgressRunner.Run(Nothing, message, Sub() Call New ProcessLauncher(String.Format(StringDecoder.Decode("", 7), StringDecoder.Decode("", 8), StringDecoder.Decode("", 0))).Launch())
+            ProgressRunner.Run(Nothing, StringDecoder.Decode("", 1), Sub() Call New ProcessLauncher(String.Format(StringDecoder.Decode("", 7), StringDecoder.Decode("", 8), StringDecoder.Decode("", 0))).Launch())
             MessageHelper.ShowMessage(SG.Tr(StringDecoder.Decode("", 1), 1062))
         End If
     End Sub
